@@ -1,0 +1,484 @@
+Option Compare Text
+
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports App.Text
+
+''' <summary>
+''' Holds one outside link of the host drawing: its original path and name, the target path and
+''' name, and the action flags. The ApplyTo methods write these to the matching database object
+''' and leave the outcome in StatusMessage.
+''' </summary>
+Friend Class ExternalReference
+
+    Public OriginalPath As String
+    Public FullPath As String
+    Public ReferenceName As String
+    Public HandleText As String
+    Public ReadOnly Host As ReferenceManager
+    ''' <summary>Returns any comments that are made while FixRefs resolves an Xref or Image.</summary>
+    Public StatusMessage As String
+    Public IsMissing As Boolean
+    Public PathFormat As FilePathTool.RelativePathFormat
+    Public OriginalName As String
+    Public IsExternal As Boolean
+    Public UseRawPath As Boolean
+    Friend ActiveTransaction As Transaction
+
+    Public ReadOnly Property IsEnabled As Boolean
+    Public Property IsTemporary As Boolean
+    Public Property IsDeferred As Boolean
+    Public ReadOnly Property GetMode As ReferenceMode
+    Public Property ShouldErase As Boolean
+    Public Property ShouldUnload As Boolean
+    Public Property ShouldReload As Boolean
+    Public Property ShouldBind As Boolean
+    Public Property ShouldOverlay As Boolean
+    Public Property AttachAsOverlay As Boolean
+
+    Public Enum ReferenceMode
+        [Default]
+        Attach
+        Overlay
+        Detach
+        Unload
+        Load
+        Reload
+        Bind
+        None
+    End Enum
+
+    Public Function GetModeLabel() As String
+        Select Case GetMode
+            Case ReferenceMode.Attach : Return TextResources.LoadText0()
+            Case ReferenceMode.Overlay : Return TextResources.LoadText1()
+            Case ReferenceMode.Unload : Return TextResources.LoadText2()
+            Case ReferenceMode.Load : Return TextResources.LoadText3()
+            Case ReferenceMode.Detach : Return TextResources.LoadText4()
+            Case ReferenceMode.Reload : Return TextResources.LoadText5()
+            Case ReferenceMode.None : Return TextResources.LoadText6()
+            Case ReferenceMode.Bind : Return TextResources.LoadText7()
+            Case Else : Return TextResources.LoadText8()
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Attach, Detach, Bind and unknown modes have no action text. Overlay and None share the
+    ''' same text.
+    ''' </summary>
+    Public Function GetModeAction() As String
+        Select Case GetMode
+            Case ReferenceMode.Attach : Return Nothing
+            Case ReferenceMode.Overlay : Return TextResources.LoadText9()
+            Case ReferenceMode.Unload : Return TextResources.LoadText2()
+            Case ReferenceMode.Load : Return TextResources.LoadText3()
+            Case ReferenceMode.Detach : Return Nothing
+            Case ReferenceMode.Reload : Return TextResources.LoadText5()
+            Case ReferenceMode.None : Return TextResources.LoadText9()
+            Case ReferenceMode.Bind : Return Nothing
+            Case Else : Return Nothing
+        End Select
+    End Function
+
+    Public ReadOnly Property GetBaseDirectory()
+        Get
+            Return System.IO.Path.GetDirectoryName(Host._filePath)
+        End Get
+    End Property
+
+    Public Sub New(originalFileName As String, originalRefName As String, originalDynamicMatch As Boolean, originalIsUrl As Boolean, _
+                   rhandle As String, actFixType As ReferenceMode, _
+                   d As ReferenceManager, _
+                   Optional relFN As FilePathTool.RelativePathFormat = FilePathTool.RelativePathFormat.Dot, _
+                   Optional usePAN As Boolean = False, _
+                   Optional isUnloaded As Boolean = False, _
+                   Optional unloading As Boolean = False _
+                   )
+
+        PathFormat = relFN
+        Host = d
+        HandleText = rhandle
+        OriginalPath = originalFileName
+        OriginalName = originalRefName
+        IsExternal = originalDynamicMatch
+        IsEnabled = originalIsUrl
+        ReferenceName = originalRefName
+        UseRawPath = usePAN
+        IsTemporary = isUnloaded
+        ' The target overlay state starts equal to the current one, so NeedsUpdate sees no
+        ' change here until a caller sets AttachAsOverlay.
+        AttachAsOverlay = IsTemporary
+        IsDeferred = unloading
+        GetMode = actFixType
+        If UseRawPath Then 'Do not apply this treatment if you need use absolute path
+            FullPath = OriginalPath
+            Exit Sub
+        End If
+
+        Dim folderOfActual As String = GetBaseDirectory
+
+        Dim theFilePath As String = OriginalPath
+        Dim OoldFN As String = TextResources.LoadText8()
+        Dim locatorOfDependencies As Integer = theFilePath.IndexOf(TextResources.LoadText10())
+        If locatorOfDependencies >= 0 Then 'Get file path without any other attached portions of a complex path.
+            OoldFN = theFilePath.Substring(locatorOfDependencies)
+            theFilePath = theFilePath.Substring(0, locatorOfDependencies)
+        End If
+        ' True when the cut path is relative. In that case the absolute result is turned back
+        ' into a relative path in PathFormat, so a relative link stays relative and an
+        ' absolute link stays absolute.
+        Dim newFNIsAbsolute As Boolean = FilePathTool.PathIsRelative(theFilePath)
+
+        FullPath = FilePathTool.FixPath2Abs(theFilePath, folderOfActual)
+
+        If newFNIsAbsolute Then
+            FullPath = FilePathTool.FixPath2Relative(FullPath, folderOfActual, PathFormat)
+        End If
+        FullPath = FullPath & OoldFN 'Append extra path informations back to this path
+
+    End Sub
+
+    Public ReadOnly Property IsPathRelative() As Boolean
+        Get
+            ' This is based on the path before conversion, not on FullPath.
+            Return FilePathTool.PathIsRelative(OriginalPath)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Erase always counts as a change. The load, unload and bind flags only count for modes
+    ''' other than Attach, None, Bind and Default. Unload only counts when the link is not
+    ''' already unloaded.
+    ''' </summary>
+    Public Function NeedsUpdate() As Boolean
+        If ShouldErase Then Return True
+        If GetMode <> ReferenceMode.Attach AndAlso GetMode <> ReferenceMode.None AndAlso GetMode <> ReferenceMode.Bind AndAlso GetMode <> ReferenceMode.[Default] Then
+            If GetMode = ReferenceMode.Overlay Then
+                If ShouldBind = True Then Return True
+                If ShouldOverlay = True Then Return True
+                If IsTemporary <> AttachAsOverlay Then Return True
+                If ShouldReload = True Then Return True
+                If IsDeferred = False AndAlso ShouldUnload = True Then Return True
+            Else
+                If ShouldReload = True Then Return True
+                If IsDeferred = False AndAlso ShouldUnload = True Then Return True
+            End If
+        End If
+
+        ' Side effect: a target equal to this resource value falls back to the original, so
+        ' later comparisons and writes use the original path or name.
+        If FullPath = TextResources.LoadText8() Then FullPath = OriginalPath
+        If ReferenceName = TextResources.LoadText8() Then ReferenceName = OriginalName
+
+        ' The path is compared without case. Option Compare Text also makes the name
+        ' comparison ignore case.
+        If OriginalPath.ToUpper = FullPath.ToUpper AndAlso OriginalName = ReferenceName Then Return False
+
+        Return True
+    End Function
+
+    ''' <summary>Fixes a DataLink and returns true if everything goes well.</summary>
+    Public Function ApplyToDataLink(ByVal aRef As DataLink) As Boolean
+
+        If NeedsUpdate() = False Then
+            Return False
+        End If
+
+        Try
+            If ShouldErase Then
+                aRef.Erase()
+                StatusMessage = TextResources.LoadText11()
+            Else
+                ' With UseRawPath the connection string is left as it is, and only the name
+                ' may change.
+                If UseRawPath = False Then aRef.ConnectionString = FullPath
+                If ReferenceName <> TextResources.LoadText8() Then aRef.Name = ReferenceName
+                StatusMessage = TextResources.LoadText12()
+            End If
+            Return True
+        Catch ex As Exception
+            StatusMessage = ex.Message
+        End Try
+        Return False
+
+    End Function
+
+    Private Sub SetIsFromOverlayReference(ByVal bTR As BlockTableRecord, swap As Boolean)
+        bTR.IsFromOverlayReference = swap
+    End Sub
+
+    ''' <summary>Fixes a block table record and returns true if everything goes well.</summary>
+    Public Function ApplyToBlock(ByVal bTR As BlockTableRecord) As Boolean
+        If NeedsUpdate() = False Then
+            Return False
+        End If
+
+        Try
+            Dim t As Transaction
+            If ShouldErase Then
+
+                t = JTBW_AutoCAD.Commons1.NewTrans(bTR.Database)
+                Using t
+                    ' Erased references are opened too (openErased is True), so they can be
+                    ' skipped here instead of failing. All references are erased before the
+                    ' record itself.
+                    For Each oID As ObjectId In bTR.GetBlockReferenceIds(True, True)
+                        Dim bR As BlockReference = t.GetObject(oID, OpenMode.ForWrite, True)
+                        If bR.IsErased Then
+                            'Skip this one. (waste of time reporting something that could not be done)
+                        Else
+                            bR.Erase()
+                        End If
+                    Next
+                    bTR.Erase()
+                    StatusMessage = TextResources.LoadText11()
+                    t.Commit()
+                End Using
+
+            Else
+                StatusMessage = TextResources.LoadText8()
+
+                If bTR.IsFromOverlayReference <> Not (AttachAsOverlay) Then
+                    Try
+                        SetIsFromOverlayReference(bTR, Not (AttachAsOverlay))
+                    Catch : End Try
+                    If bTR.IsFromOverlayReference = Not (AttachAsOverlay) Then
+                        StatusMessage &= TextResources.LoadText13()
+                    Else
+                        StatusMessage &= TextResources.LoadText14()
+                    End If
+                End If
+
+                ' The host database is kept here for the ReloadXrefs and BindXrefs calls
+                ' below.
+                Dim OriginalBlockTable As Database = bTR.Database
+
+                ' Binding needs a loaded, resolved reference, so an unloaded or unresolved one
+                ' is reloaded first.
+                If (ShouldBind Or ShouldOverlay) AndAlso (bTR.IsUnloaded Or bTR.IsResolved = False) Then
+                    ShouldReload = True
+                End If
+
+                If ShouldUnload Then
+                    bTR.IsUnloaded = True
+                    StatusMessage &= TextResources.LoadText15()
+                ElseIf ShouldReload Then
+                    ' A reload is done as an unload followed by either ReloadXrefs, when a
+                    ' bind follows, or clearing IsUnloaded. Reload errors are ignored, so a
+                    ' failed bind reports its own exception.
+                    bTR.IsUnloaded = True
+                    If (ShouldBind Or ShouldOverlay) Then
+                        Try
+                            Dim bTRcs As New ObjectIdCollection
+                            bTRcs.Add(CType(bTR, DBObject).Id)
+                            OriginalBlockTable.ReloadXrefs(bTRcs)
+                        Catch ex As Exception
+                        End Try
+                    Else
+                        bTR.IsUnloaded = False
+                    End If
+                    StatusMessage &= TextResources.LoadText16()
+                End If
+
+                IsTemporary = Not (bTR.IsFromOverlayReference)
+
+                ' After this point IsTemporary and IsDeferred hold the record's real state,
+                ' not the requested one.
+                IsDeferred = bTR.IsUnloaded 'Change input to current status.
+                If bTR.PathName.ToLower <> FullPath.ToLower Then
+                    bTR.PathName = FullPath
+                    StatusMessage &= TextResources.LoadText17()
+                End If
+                If ReferenceName <> TextResources.LoadText8() AndAlso bTR.Name <> ReferenceName Then
+
+                    Dim xrefDatabase As Database
+                    Dim origName As String
+                    ' Layers are renamed in the reference's own database if it can be read,
+                    ' and in the host database otherwise.
+                    xrefDatabase = bTR.GetXrefDatabase(True)
+                    If xrefDatabase Is Nothing Then xrefDatabase = bTR.Database
+                    origName = bTR.Name
+                    bTR.Name = ReferenceName
+                    StatusMessage &= TextResources.LoadText18()
+                    ' update the corresponding layers
+                    If xrefDatabase IsNot Nothing Then
+                        With New JTBW_AutoCAD.AcadDrawing(xrefDatabase, JTBW_AutoCAD.Commons1.NewTrans(bTR.Database))
+                            Using .Transaction
+                                Try
+                                    Dim myLayer As LayerTable = .Layers(OpenMode.ForRead)
+                                    For Each layerTableRecordID As ObjectId In myLayer
+                                        Dim layerTableRecord As LayerTableRecord = .Transaction.GetObject(layerTableRecordID, OpenMode.ForWrite)
+                                        ' Only layers whose names contain the old block name
+                                        ' plus this separator are renamed, with the same
+                                        ' separator kept. An error stops the loop, but the
+                                        ' commit still keeps the renames done so far.
+                                        If layerTableRecord.Name.Contains(origName & TextResources.LoadText19()) Then
+                                            layerTableRecord.Name = layerTableRecord.Name.Replace(origName & TextResources.LoadText19(), ReferenceName & TextResources.LoadText19())
+                                        End If
+                                    Next
+                                Catch ex As Exception
+                                End Try
+                                .Transaction.Commit()
+                            End Using
+                        End With
+                    End If
+                End If
+
+                If ShouldBind Or ShouldOverlay Then
+                    Dim bTRcs As New ObjectIdCollection
+                    bTRcs.Add(CType(bTR, DBObject).Id)
+                    ' The second argument chooses insert-style binding when ShouldOverlay is
+                    ' set. ShouldBind gives a normal bind.
+                    OriginalBlockTable.BindXrefs(bTRcs, ShouldOverlay)
+                    If ShouldBind Then
+                        StatusMessage &= TextResources.LoadText20()
+                    Else
+                        StatusMessage &= TextResources.LoadText21()
+                    End If
+                End If
+
+            End If
+            Return True
+        Catch ex As Exception
+            ' The message still equal to its start value means nothing was applied, which
+            ' returns False. Otherwise some change already took effect, and True is returned
+            ' along with the error text.
+            If StatusMessage = TextResources.LoadText8() Then
+                StatusMessage &= ex.Message
+                Return False
+            Else
+                StatusMessage &= ex.Message
+                Return True
+                'Into this case it looks like the change was done but a second step had an exception.
+            End If
+        End Try
+    End Function
+
+    ''' <summary>Fixes an image or raster and returns true if everything goes well.</summary>
+    Public Function ApplyToRasterImage(ByRef aRef As RasterImageDef, riForThisObject As DictionaryEntry) As Boolean
+        If NeedsUpdate() = False Then
+            Return False
+        End If
+
+        Try
+
+            If ShouldErase Then
+                AllXPaths.Detach(aRef, riForThisObject)
+                StatusMessage = TextResources.LoadText11()
+            Else
+
+                If ShouldUnload Then
+                    aRef.Unload(True)
+                ElseIf ShouldReload Then
+                    aRef.Load()
+                    aRef.OpenImage()
+                End If
+
+                ' Records whether the image is loaded before the path and name change.
+                IsDeferred = Not aRef.IsLoaded
+
+                Try
+                    aRef.SourceFileName = FullPath
+                Catch ex As Exception
+                    StatusMessage = ex.Message
+                End Try
+                If ReferenceName <> TextResources.LoadText8() AndAlso ReferenceName.ToUpper <> OriginalName.ToUpper Then
+                    AllXPaths.RenameTo(ReferenceName, aRef)
+                    ' The handle text is read again after the rename.
+                    HandleText = aRef.Handle.ToString
+                End If
+                If Not aRef.IsLoaded AndAlso Not IsDeferred Then
+                    Try
+                        aRef.Load()
+                        aRef.OpenImage()
+                    Catch ex As Exception : End Try
+                End If
+
+                If StatusMessage = TextResources.LoadText8() Then
+                    StatusMessage = TextResources.LoadText12()
+                End If
+
+            End If
+
+            Return True
+        Catch ex As Exception
+            StatusMessage = ex.Message
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>Fixes an underlay and returns true if everything goes well.</summary>
+    Public Function ApplyToUnderlay(ByRef aRef As UnderlayDefinition, riForThisObject As DictionaryEntry, oldAcDoc As Document) As Boolean
+        If NeedsUpdate() = False Then
+            Return False
+        End If
+
+        Try
+
+            If ShouldErase Then
+                AllXPaths.Detach(aRef, riForThisObject)
+                StatusMessage = TextResources.LoadText11()
+            Else
+
+                If ShouldUnload Then
+                    aRef.Unload()
+                ElseIf ShouldReload Then
+                    ' With a document, the underlay is reloaded by unloading and loading it.
+                    ' Without one, it is renamed to a temporary name and back, but only when
+                    ' no different name was asked for.
+                    If oldAcDoc IsNot Nothing Then
+                        aRef.Unload() 'Needed on .net interface to read value from method
+                        aRef.Load(Nothing)
+                    ElseIf ReferenceName = TextResources.LoadText8() OrElse ReferenceName.ToUpper = OriginalName.ToUpper Then
+                        ReferenceName = OriginalName & TextResources.LoadText22()
+                        AllXPaths.RenameTo(ReferenceName, aRef)
+                        AllXPaths.RenameTo(OriginalName, aRef)
+                        HandleText = aRef.Handle.ToString
+                    End If
+                End If
+
+                ' Records whether the underlay is loaded after the reload step.
+                IsDeferred = Not aRef.Loaded
+
+                Try
+                    aRef.SourceFileName = FullPath
+                Catch ex As Exception
+                    StatusMessage = ex.Message
+                End Try
+
+                If ReferenceName <> TextResources.LoadText8() AndAlso ReferenceName.ToUpper <> OriginalName.ToUpper Then
+                    AllXPaths.RenameTo(ReferenceName, aRef)
+                    HandleText = aRef.Handle.ToString
+                    ReferenceManager.ValidationDisabled = True
+                End If
+
+                If StatusMessage = TextResources.LoadText8() Then
+                    StatusMessage = TextResources.LoadText12()
+                End If
+
+            End If
+
+            Return True
+        Catch ex As Exception
+            StatusMessage = ex.Message
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>Fixes a data extraction file reference.</summary>
+    Public Function ApplyToDxFile(aREf As Autodesk.AutoCAD.DataExtraction.DxFileReference) As Boolean
+
+        Try
+            ' This does not call NeedsUpdate, so the path is always written. The first
+            ' argument is the root of FullPath.
+            aREf.[Set](System.IO.Path.GetPathRoot(Me.FullPath), Me.FullPath)
+            StatusMessage = TextResources.LoadText12()
+            Return True
+        Catch ex As Exception
+            StatusMessage = ex.Message
+        End Try
+        Return False
+
+    End Function
+
+End Class
