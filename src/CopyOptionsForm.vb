@@ -17,4 +17,32 @@ Friend Class CopyOptionsForm
         Me.Close()
 
     End Sub
+
+    Public Function GetXrefsCheckBox() As System.Windows.Forms.CheckBox
+        Return chXrefs
+    End Function
+
+    Public Function GetKeepDateCheckBox() As System.Windows.Forms.CheckBox
+        Return chKeepDate
+    End Function
+
+    Public Function GetSelectFolderButton() As System.Windows.Forms.Button
+        Return cmdSelectFolder
+    End Function
+
+    Public Function GetSelectSubFoldersButton() As System.Windows.Forms.Button
+        Return cmdSelectSubFolders
+    End Function
+
+    Public Function GetSelectDrawingsButton() As System.Windows.Forms.Button
+        Return cmdSelectDrawings
+    End Function
+
+    Public Function GetSelectAllOpenButton() As System.Windows.Forms.Button
+        Return cmdSelectAllOpen
+    End Function
+
+    Public Function GetSelectDxesButton() As System.Windows.Forms.Button
+        Return cmdSelectDXEs
+    End Function
 End Class

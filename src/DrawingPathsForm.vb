@@ -437,7 +437,7 @@ Partial Friend Class DrawingPathsForm
                     PathObject.ShouldOverlay = False
                     PathObject.ShouldUnload = False
                     PathObject.ShouldErase = False
-                    PathObject.AttachAsOverlay = False
+                    PathObject.AttachAsOverlay = PathObject.IsTemporary
                 Else
                     PathObject = CType(row.Tag, ExternalReference)
                     If Not PathObject.UseRawPath Then

@@ -46,6 +46,15 @@ Friend Class ExternalReference
         Reload
         Bind
         None
+        OtherUnderlay
+        DataLink2 = Attach
+        Xref = Overlay
+        RasterImage = Detach
+        PdfUnderlay = Unload
+        DgnUnderlay = Load
+        DwfUnderlay = Reload
+        ExtractionFolder = Bind
+        ExtractionFile = None
     End Enum
 
     Public Function GetModeLabel() As String

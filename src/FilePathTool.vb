@@ -17,13 +17,13 @@ Public Class FilePathTool
 
     Public Shared Function PathIsRelative(ByVal path As String) As Boolean
         ' Paths shorter than two characters are never relative. A match of sDotSlashDotSlash
-        ' counts as absolute. Otherwise a path is relative when it matches sDotDotSlash or its
-        ' second character isn't sDisksShare.
+        ' counts as absolute. Otherwise a path is relative when it matches sDotDotSlash or it
+        ' isn't rooted.
         If path.Length > 1 Then
             If path Like My.Settings.sDotSlashDotSlash Then
                 Return False
             Else
-                Return (path Like My.Settings.sDotSlashDotSlash Or path Like My.Settings.sDotDotSlash Or path.Substring(1, 1) <> My.Settings.sDisksShare)
+                Return (path Like My.Settings.sDotSlashDotSlash Or path Like My.Settings.sDotDotSlash Or Not IO.Path.IsPathRooted(path))
             End If
         End If
 
