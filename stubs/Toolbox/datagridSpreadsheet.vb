@@ -55,6 +55,8 @@ Namespace Toolbox
 
         Public Sub New(ByVal grid As DataGridView)
             _DataGridView = grid
+            ' Mono's grid paints a style without a font with none (no fallback to the grid's font).
+            cellstyleLocked.Font = grid.Font
             AddHandler grid.CellValueChanged, AddressOf OnCellValueChanged
             AddHandler grid.CellBeginEdit, Sub() _editing = True
             AddHandler grid.CellEndEdit, Sub() _editing = False
