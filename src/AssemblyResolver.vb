@@ -42,9 +42,9 @@ Module AssemblyResolver
     Private Function OnAssemblyResolve(ByVal sender As Object, ByVal args As ResolveEventArgs) As Assembly
         Dim foundAssembly As Assembly
         _mainAssembly.GetReferencedAssemblies()
-        ' args.Name must contain the LoadText237 separator; IndexOf gives -1 otherwise and
-        ' Substring then throws.
-        Dim name As String = args.Name.Substring(0, args.Name.IndexOf(TextResources.LoadText237()))
+        ' The simple name is what stands before the LoadText237 separator, or the whole name
+        ' when it has none.
+        Dim name As String = Split(args.Name, TextResources.LoadText237())(0)
         If name.EndsWith(TextResources.LoadText238()) Then
             foundAssembly = Nothing
         ElseIf name.EndsWith(TextResources.LoadText239()) Then

@@ -322,7 +322,7 @@ Public Class md_Commands
 
     ''' <summary>
     ''' Processes the selection, then repeats with newly found referenced files until a pass finds
-    ''' none.
+    ''' none or Cancel is clicked.
     ''' </summary>
     Private Shared Sub FixFiles2(ByVal dwgfiles As ReadOnlyCollection(Of String))
         ' We shall collect the info in the list dwgfixinfo
@@ -331,8 +331,8 @@ Public Class md_Commands
         ' Progressing
         Dim prog As New ProgressionBarX(Nothing)
         Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog(prog.DisplayForm)
-        ' l holds the upper-cased names of every file seen in any pass, so a file is never queued
-        ' twice across passes.
+        ' l holds the upper-cased names of every file seen or queued in any pass, so a file is
+        ' never queued twice.
         Dim l As New List(Of String)()  ' for storing uppercase filenames for the comparison
         Dim l2 As New List(Of String)()
         Do
@@ -388,6 +388,7 @@ Public Class md_Commands
                                 (l.Contains(patch2full2.ToUpper) = False) Then
                                 ' Add missing file to be processed
                                 l2.Add(patch2full2)
+                                l.Add(patch2full2.ToUpper)
                             End If
                         Next
                     End If
@@ -400,8 +401,8 @@ Public Class md_Commands
                     ' Silent skip dwg file until dwgprops are fixed
                 End Try
             Next
-            If l2.Count <= 0 Then
-                Exit Do ' nothing added, already here
+            If l2.Count <= 0 OrElse prog.CancelClicked Then
+                Exit Do ' nothing added, already here, or cancelled
             End If
             ' ReadOnlyCollection only wraps the list, and l2 is cleared at the start of the next
             ' pass, so the next pass needs its own copy.

@@ -86,6 +86,9 @@ Public Class CommandTests
             For Each skipped As String In {".resources", ".XmlSerializers"}
                 Assert.ThrowsAny(Of IOException)(Function() Assembly.Load("Dl" & tag & skipped & ", Version=0.0.0.0"))
             Next
+            ' A request by the simple name alone, without the separator, is found too.
+            MakeDll(extra, "Dl" & tag & "Simple")
+            Assert.Equal(Unix(Path.Combine(extra, "Dl" & tag & "Simple.dll")), Unix(Assembly.Load("Dl" & tag & "Simple").Location))
         Finally
             File.Delete(listFile)
             LoadSharedDlls.ExtraFolders.Remove(extra)
@@ -239,13 +242,19 @@ Public Class CommandTests
     <Fact>
     Public Sub Scanning_CancelInProgressWindowStopsThePass()
         Dim root As String = NewFolder()
-        Dim files As String() = {"a", "b", "c"}.Select(Function(n) Drawing(Path.Combine(root, n & ".dwg"), "AC1015")).ToArray()
-        Settings.OpenDrawingIncludingXrefs = False
-        Using New Answers(Sub(f) Click(f, "Cancel"))
-            ' The answer is due at the first progress step: Cancel is clicked there, the pass stops after that drawing.
-            Threading.Thread.Sleep(200)
-            Assert.Equal({files(0)}, Scan(files).Select(Function(m) m._filePath))
-        End Using
+        Dim files As String() = {"a", "b", "c"}.Select(Function(n) Drawing(Path.Combine(root, n & ".dwg"), "AC1015", "XREF 1A x .\x.dwg 0 0")).ToArray()
+        Drawing(Path.Combine(root, "x.dwg"), "AC1015")
+        Settings.OpenDrawingIncludingXrefs = True
+        Try
+            Using New Answers(Sub(f) Click(f, "Cancel"))
+                ' The answer is due at the first progress step: Cancel is clicked there, and the scan stops after
+                ' that drawing, with no further pass for the xref it found.
+                Threading.Thread.Sleep(200)
+                Assert.Equal({files(0)}, Scan(files).Select(Function(m) m._filePath))
+            End Using
+        Finally
+            Settings.OpenDrawingIncludingXrefs = False
+        End Try
     End Sub
 
 End Class
