@@ -59,15 +59,15 @@ Module FileOperations
         Else
             Dim intLevels As Integer = 0
             Dim blnDotSlash As Boolean = False
-            If strPath.Substring(0, 2) = My.Settings.sDotSlash Then
+            If Left(strPath, 2) = My.Settings.sDotSlash Then
                 blnDotSlash = True
                 intLevels = 1
             Else
                 Dim intPos As Integer = 0
                 Try
-                    ' Counts sDotDotSlash tokens three characters at a time. Reading past the end
-                    ' resets the count to zero, which sends the path to the non-relative branch.
-                    While strPath.Substring(intPos, 3) = My.Settings.sDotDotSlash
+                    ' Counts sDotDotSlash tokens three characters at a time, up to the first
+                    ' other text.
+                    While Mid(strPath, intPos + 1, 3) = My.Settings.sDotDotSlash
                         intLevels = intLevels + 1
                         intPos = intPos + 3
                     End While
@@ -110,7 +110,7 @@ Module FileOperations
                         If strParent = My.Settings.sFolder Then
                             Exit Do
                         End If
-                        strCandidate = strFolder & strPath.Substring(strParent.Length)
+                        strCandidate = strFolder & strPath.Substring(strParent.Length - If(strParent.EndsWith(My.Settings.sDisksShare), 1, 0))
                         If File.Exists(strCandidate) Then
                             Return strCandidate
                         End If

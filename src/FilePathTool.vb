@@ -46,8 +46,8 @@ Public Class FilePathTool
                 ' i starts at 1, so a path under the current folder gets the prefix once, and each
                 ' folder climbed adds one more. Climbing past the root returns path unchanged.
                 Dim i As Integer = 1
-                'path is compared with the current path (implemented as the fullpath variable):
-                While path.ToUpper.Contains(fullpath.ToUpper) = False
+                'path is compared with the current path (implemented as the fullpath variable), whole folder names only:
+                While WithSeparator(path).ToUpper.Contains(WithSeparator(fullpath).ToUpper) = False
                     'path gets shortened from the right until it is the same than the current path:
                     fullpath = IO.Path.GetDirectoryName(fullpath)
                     i = i + 1 'counter is increased for each time the relative path goes back a folder
@@ -93,6 +93,12 @@ Public Class FilePathTool
         Catch
             Return path
         End Try
+    End Function
+
+    ''' <summary>The folder ending in sDisksShare, so that it matches whole folder names only.</summary>
+    Private Shared Function WithSeparator(ByVal folder As String) As String
+        If folder.EndsWith(My.Settings.sDisksShare) Then Return folder
+        Return folder & My.Settings.sDisksShare
     End Function
 
     ''' <summary>
@@ -175,7 +181,7 @@ Public Class FilePathTool
             Dim newFile As String
             'if the file already exists AND it was ALREADY in the right folder, returns the same path
             If FileIO.FileSystem.FileExists(path) = True OrElse FileIO.FileSystem.DirectoryExists(path) = True Then 'file exists
-                If path.ToUpper.Contains(sourceFolderPath.ToUpper) = True Then 'file is in Source folder
+                If WithSeparator(path).ToUpper.Contains(WithSeparator(sourceFolderPath).ToUpper) = True Then 'file is in Source folder
                     Return path
                 End If
             End If

@@ -23,6 +23,8 @@ Public Class RuleTests
         Assert.Equal(".\c.dwg", FilePathTool.FixPath2Relative(base & "\c.dwg", base, Format.DotDotSlash))
         ' A drawing's own path as the base counts from its folder.
         Assert.Equal(".\c.dwg", FilePathTool.FixPath2Relative(base & "\c.dwg", Path.Combine(base, "plan.dwg"), Format.Dot))
+        ' A sibling folder whose name starts with the folder's name is no part of it.
+        Assert.Equal("..\y2\c.dwg", FilePathTool.FixPath2Relative(a & "\y2\c.dwg", a & "\y", Format.Dot))
         ' No common root, or already relative: unchanged.
         Assert.Equal("\\srv\share\b.dwg", FilePathTool.FixPath2Relative("\\srv\share\b.dwg", base, Format.DotDotSlash))
         Assert.Equal("..\x\b.dwg", FilePathTool.FixPath2Relative("..\x\b.dwg", base, Format.Dot))
@@ -65,6 +67,14 @@ Public Class RuleTests
         Dim xref As ExternalReference = New ReferenceManager(plan)._xrefRefs("1A")
         Assert.Equal("..\xrefs\b.dwg", xref.FullPath)
         Assert.False(xref.NeedsUpdate())
+    End Sub
+
+    <Fact>
+    Public Sub ResolveDestinationPath_ClimbsOneFolderForEachParentToken()
+        Dim root As String = NewFolder()
+        Dim base As String = Path.Combine(root, "a", "b")
+        Directory.CreateDirectory(base)
+        Assert.Equal(root & "\ab", FileOperations.ResolveDestinationPath("..\..\ab", base))
     End Sub
 
     ''' <summary>Whether a reference of that kind (attached, loaded unless deferred) needs an update after the change.</summary>
