@@ -302,10 +302,9 @@ Friend Class ExternalReference
 
                     Dim xrefDatabase As Database
                     Dim origName As String
-                    ' Layers are renamed in the reference's own database if it can be read,
-                    ' and in the host database otherwise.
-                    xrefDatabase = bTR.GetXrefDatabase(True)
-                    If xrefDatabase Is Nothing Then xrefDatabase = bTR.Database
+                    ' Layers are renamed in the host database, which holds the xref-dependent
+                    ' layers.
+                    xrefDatabase = bTR.Database
                     origName = bTR.Name
                     bTR.Name = ReferenceName
                     StatusMessage &= TextResources.LoadText18()
@@ -439,8 +438,7 @@ Friend Class ExternalReference
                         aRef.Unload() 'Needed on .net interface to read value from method
                         aRef.Load(Nothing)
                     ElseIf ReferenceName = TextResources.LoadText8() OrElse ReferenceName.ToUpper = OriginalName.ToUpper Then
-                        ReferenceName = OriginalName & TextResources.LoadText22()
-                        AllXPaths.RenameTo(ReferenceName, aRef)
+                        AllXPaths.RenameTo(OriginalName & TextResources.LoadText22(), aRef)
                         AllXPaths.RenameTo(OriginalName, aRef)
                         HandleText = aRef.Handle.ToString
                     End If

@@ -137,6 +137,7 @@ Friend Class ReferenceManager
         OrElse (doc IsNot Nothing _
                 AndAlso doc.IsReadOnly) Then
             _loadError = TextResources.LoadText37()
+            If doc Is Nothing Then mDatabase.Dispose()
             Return
         End If
 
@@ -372,7 +373,7 @@ Friend Class ReferenceManager
                                         StartTransaction
 
         ' The reopened database becomes the working database while references are changed. The
-        ' previous one is restored at the end of this method.
+        ' previous one is restored once the transaction ends.
         Dim tempWorkingDb As Database = HostApplicationServices.WorkingDatabase
         HostApplicationServices.WorkingDatabase = mDatabase
 
@@ -423,12 +424,11 @@ Friend Class ReferenceManager
 
                     If fr.ApplyToBlock(modBr) Then
                         doOverwriteDrawing = True
-                        ' Bound or overlaid xrefs are not reloaded. Erased ones and ones that were
-                        ' already unloaded are not reloaded either.
+                        ' Bound, overlaid or unloaded xrefs are not reloaded. Erased ones and ones
+                        ' that were already unloaded are not reloaded either.
                         If fr.ShouldBind Or
                             fr.ShouldOverlay Then
                         ElseIf fr.ShouldUnload Then
-                            xrefsToReload.Add(br.ObjectId)
                         Else
                             If fr.ShouldErase OrElse
                                br.IsUnloaded Then
@@ -536,6 +536,7 @@ Friend Class ReferenceManager
             AllXPaths.Transaction = Nothing
 
         End Using
+        HostApplicationServices.WorkingDatabase = tempWorkingDb
 
         ' A drawing open in the editor is not saved to disk here. It is only regenerated, and the
         ' result text says whether it changed.
@@ -583,8 +584,8 @@ Friend Class ReferenceManager
             End Try
         Else
             _saveResult = TextResources.LoadText47()
+            mDatabase.Dispose()
         End If
-        HostApplicationServices.WorkingDatabase = tempWorkingDb
     End Sub
 
     ''' <summary>

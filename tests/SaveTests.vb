@@ -63,6 +63,8 @@ Public Class SaveTests
             "IMAGE 2A logo img\logo.png 1", "REF 2B 2A", "PDF 3A sheet docs\sheet.pdf 1", "REF 3B 3A",
             "DATALINK 4A link data\book.xlsx!Sheet1!A1:B4 AcExcel 0", "TABLE 4B 4A"}
         Dim plan As String = Drawing(Path.Combine(folder, "plan.dwg"), "AC1015", objects)
+        ' The xref is found: its own layers are not the host's dependent ones.
+        Drawing(Path.Combine(folder, "xrefs", "site.dwg"), "AC1015", "LAYER 1C Walls")
         Dim newer As String = Drawing(Path.Combine(folder, "newer.dwg"), "AC1027", "XREF 1A a a.dwg 0 0")
 
         Using form As DrawingPathsForm = Ok(Sub(f)
@@ -92,7 +94,8 @@ Public Class SaveTests
         Dim file As String = Drawing(Path.Combine(folder, "acts.dwg"), "AC1015",
             "XREF 1A x1 .\x1.dwg 0 0", "INSERT 1B 1A", "XREF 2A x2 .\x2.dwg 0 0", "XREF 3A x3 .\x3.dwg 1 0",
             "XREF 4A x4 .\x4.dwg 0 0", "XREF 5A x5 .\x5.dwg 0 1", "XREF 6A x6 .\x6.dwg 0 0", "LAYER 6B x6|Doors",
-            "XREF 7A x7 .\x7.dwg 0 0", "LAYER 7B x7|Roof", "IMAGE 8A img i.png 1", "REF 8B 8A", "DWF 9A und u.dwf 1", "REF 9B 9A")
+            "XREF 7A x7 .\x7.dwg 0 0", "LAYER 7B x7|Roof", "IMAGE 8A img i.png 1", "REF 8B 8A", "DWF 9A und u.dwf 1", "REF 9B 9A",
+            "DWF 9C und2 .\u2.dwf 1", "REF 9D 9C")
 
         ' The flags as frmEdit's Detach, Overlay, Attach, Unload, Reload, Bind and Bind insert set them.
         Using form As DrawingPathsForm = Ok(Sub(f)
@@ -105,11 +108,13 @@ Public Class SaveTests
                                                 Ref(f, "x7").ShouldOverlay = True
                                                 Ref(f, "img").ShouldErase = True
                                                 Ref(f, "und").ShouldErase = True
+                                                Ref(f, "und2").ShouldReload = True
                                             End Sub, file)
         End Using
 
         Assert.Equal({"AC1021", "XREF 2A x2 .\x2.dwg 1 0", "XREF 3A x3 .\x3.dwg 0 0", "XREF 4A x4 .\x4.dwg 0 1",
-                      "XREF 5A x5 .\x5.dwg 0 0", "BLOCK 6A x6", "LAYER 6B x6$0$Doors", "BLOCK 7A x7", "LAYER 7B Roof"}, Lines(file))
+                      "XREF 5A x5 .\x5.dwg 0 0", "BLOCK 6A x6", "LAYER 6B x6$0$Doors", "BLOCK 7A x7", "LAYER 7B Roof",
+                      "DWF 9C und2 .\u2.dwf 1", "REF 9D 9C"}, Lines(file))
     End Sub
 
     <Fact>
@@ -132,16 +137,21 @@ Public Class SaveTests
 
     <Fact>
     Public Sub Ok_ChangesAnOpenDrawingInMemoryOnly()
-        Dim file As String = Drawing(Path.Combine(NewFolder(), "open.dwg"), "AC1015", "XREF 1A a a.dwg 0 0")
+        Dim file As String = Drawing(Path.Combine(NewFolder(), "open.dwg"), "AC1015", "XREF 1A a a.dwg 0 0", "XREF 2A u u.dwg 0 0")
         OpenDocument(file)
 
-        Using form As DrawingPathsForm = Ok(Sub(f) Fix(f, "a", "b.dwg"), file)
+        Using form As DrawingPathsForm = Ok(Sub(f)
+                                                Fix(f, "a", "b.dwg")
+                                                Ref(f, "u").ShouldUnload = True
+                                            End Sub, file)
             Assert.Equal(TextResources.LoadText46(), SaveStatus(form, 0))
         End Using
 
-        Assert.Equal({"AC1015", "XREF 1A a a.dwg 0 0"}, Lines(file))
+        Assert.Equal({"AC1015", "XREF 1A a a.dwg 0 0", "XREF 2A u u.dwg 0 0"}, Lines(file))
         Assert.False(IO.File.Exists(Path.ChangeExtension(file, ".bak")))
-        Assert.Equal("b.dwg", New ReferenceManager(file)._xrefRefs("1A").OriginalPath)
+        Dim loaded As ReferenceManager = New ReferenceManager(file)
+        Assert.Equal("b.dwg", loaded._xrefRefs("1A").OriginalPath)
+        Assert.True(loaded._xrefRefs("2A").IsDeferred) ' the unloaded xref is not reloaded
     End Sub
 
     <Fact>

@@ -197,12 +197,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return ids
         End Function
 
-        ''' <summary>The database holding the xref-dependent symbols: the host database for a
-        ''' resolved xref, Nothing otherwise.</summary>
-        Public Function GetXrefDatabase(includeUnresolved As Boolean) As Database
-            Return If(IsResolved, Database, Nothing)
-        End Function
-
         Friend Sub Resolve()
             State = If(Database.FindFile(PathName) Is Nothing, DatabaseServices.XrefStatus.FileNotFound, DatabaseServices.XrefStatus.Resolved)
         End Sub
