@@ -784,6 +784,7 @@ Partial Friend Class DrawingPathsForm
             Next
             MessageBoxX.Release(Nothing)
         End If
+        f3.Dispose()
 
         Me.DgvFilePaths.ResumeLayout()
         Me.ResumeLayout()
