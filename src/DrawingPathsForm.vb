@@ -613,7 +613,7 @@ Partial Friend Class DrawingPathsForm
     End Sub
 
     ''' <summary>
-    ''' For DataLink2, ExtractionFile, ExtractionFolder and mode 0, the attach text from
+    ''' For DataLink, ExtractionFile, ExtractionFolder and Default, the attach text from
     ''' NewFilePathRow stays as it is. For other modes a pending erase replaces everything else
     ''' with a red label.
     ''' </summary>
@@ -622,10 +622,10 @@ Partial Friend Class DrawingPathsForm
                                         ByRef blnNameChanged As Boolean)
 
         row.Cells(ColAttach.Index).Style = objSpreadSheet.cellstyleLocked
-        If Not PathObject.GetMode() = ExternalReference.ReferenceMode.DataLink2 AndAlso
+        If Not PathObject.GetMode() = ExternalReference.ReferenceMode.DataLink AndAlso
            Not PathObject.GetMode() = ExternalReference.ReferenceMode.ExtractionFile AndAlso
            Not PathObject.GetMode() = ExternalReference.ReferenceMode.ExtractionFolder AndAlso
-           Not (PathObject.GetMode() = 0) Then
+           Not (PathObject.GetMode() = ExternalReference.ReferenceMode.[Default]) Then
 
             If PathObject.ShouldErase Then
                 blnNameChanged = False

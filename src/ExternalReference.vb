@@ -38,53 +38,45 @@ Friend Class ExternalReference
 
     Public Enum ReferenceMode
         [Default]
-        Attach
-        Overlay
-        Detach
-        Unload
-        Load
-        Reload
-        Bind
-        None
+        DataLink
+        Xref
+        RasterImage
+        PdfUnderlay
+        DgnUnderlay
+        DwfUnderlay
+        ExtractionFolder
+        ExtractionFile
         OtherUnderlay
-        DataLink2 = Attach
-        Xref = Overlay
-        RasterImage = Detach
-        PdfUnderlay = Unload
-        DgnUnderlay = Load
-        DwfUnderlay = Reload
-        ExtractionFolder = Bind
-        ExtractionFile = None
     End Enum
 
     Public Function GetModeLabel() As String
         Select Case GetMode
-            Case ReferenceMode.Attach : Return TextResources.LoadText0()
-            Case ReferenceMode.Overlay : Return TextResources.LoadText1()
-            Case ReferenceMode.Unload : Return TextResources.LoadText2()
-            Case ReferenceMode.Load : Return TextResources.LoadText3()
-            Case ReferenceMode.Detach : Return TextResources.LoadText4()
-            Case ReferenceMode.Reload : Return TextResources.LoadText5()
-            Case ReferenceMode.None : Return TextResources.LoadText6()
-            Case ReferenceMode.Bind : Return TextResources.LoadText7()
+            Case ReferenceMode.DataLink : Return TextResources.LoadText0()
+            Case ReferenceMode.Xref : Return TextResources.LoadText1()
+            Case ReferenceMode.PdfUnderlay : Return TextResources.LoadText2()
+            Case ReferenceMode.DgnUnderlay : Return TextResources.LoadText3()
+            Case ReferenceMode.RasterImage : Return TextResources.LoadText4()
+            Case ReferenceMode.DwfUnderlay : Return TextResources.LoadText5()
+            Case ReferenceMode.ExtractionFile : Return TextResources.LoadText6()
+            Case ReferenceMode.ExtractionFolder : Return TextResources.LoadText7()
             Case Else : Return TextResources.LoadText8()
         End Select
     End Function
 
     ''' <summary>
-    ''' Attach, Detach, Bind and unknown modes have no action text. Overlay and None share the
-    ''' same text.
+    ''' Data links, raster images, extraction folders and unknown kinds have no action text. Xrefs
+    ''' and extraction files share the same text.
     ''' </summary>
     Public Function GetModeAction() As String
         Select Case GetMode
-            Case ReferenceMode.Attach : Return Nothing
-            Case ReferenceMode.Overlay : Return TextResources.LoadText9()
-            Case ReferenceMode.Unload : Return TextResources.LoadText2()
-            Case ReferenceMode.Load : Return TextResources.LoadText3()
-            Case ReferenceMode.Detach : Return Nothing
-            Case ReferenceMode.Reload : Return TextResources.LoadText5()
-            Case ReferenceMode.None : Return TextResources.LoadText9()
-            Case ReferenceMode.Bind : Return Nothing
+            Case ReferenceMode.DataLink : Return Nothing
+            Case ReferenceMode.Xref : Return TextResources.LoadText9()
+            Case ReferenceMode.PdfUnderlay : Return TextResources.LoadText2()
+            Case ReferenceMode.DgnUnderlay : Return TextResources.LoadText3()
+            Case ReferenceMode.RasterImage : Return Nothing
+            Case ReferenceMode.DwfUnderlay : Return TextResources.LoadText5()
+            Case ReferenceMode.ExtractionFile : Return TextResources.LoadText9()
+            Case ReferenceMode.ExtractionFolder : Return Nothing
             Case Else : Return Nothing
         End Select
     End Function
@@ -155,14 +147,14 @@ Friend Class ExternalReference
     End Property
 
     ''' <summary>
-    ''' Erase always counts as a change. The load, unload and bind flags only count for modes
-    ''' other than Attach, None, Bind and Default. Unload only counts when the link is not
+    ''' Erase always counts as a change. The load, unload and bind flags only count for kinds
+    ''' other than DataLink, ExtractionFile, ExtractionFolder and Default. Unload only counts when the link is not
     ''' already unloaded.
     ''' </summary>
     Public Function NeedsUpdate() As Boolean
         If ShouldErase Then Return True
-        If GetMode <> ReferenceMode.Attach AndAlso GetMode <> ReferenceMode.None AndAlso GetMode <> ReferenceMode.Bind AndAlso GetMode <> ReferenceMode.[Default] Then
-            If GetMode = ReferenceMode.Overlay Then
+        If GetMode <> ReferenceMode.DataLink AndAlso GetMode <> ReferenceMode.ExtractionFile AndAlso GetMode <> ReferenceMode.ExtractionFolder AndAlso GetMode <> ReferenceMode.[Default] Then
+            If GetMode = ReferenceMode.Xref Then
                 If ShouldBind = True Then Return True
                 If ShouldOverlay = True Then Return True
                 If IsTemporary <> AttachAsOverlay Then Return True

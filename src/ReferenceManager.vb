@@ -185,7 +185,7 @@ Friend Class ReferenceManager
                                                         False, _
                                                         unused, _
                                                         ln.Handle.ToString, _
-                                                        ExternalReference.ReferenceMode.DataLink2, _
+                                                        ExternalReference.ReferenceMode.DataLink, _
                                                         Me, _
                                                         FilePathTool.RelativePathFormat.DotDotSlash, _
                                                         udlfound, _

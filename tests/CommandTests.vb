@@ -192,7 +192,7 @@ Public Class CommandTests
         Dim plan As ReferenceManager = info(0)
         Assert.Null(plan._loadError)
         Dim refs = {plan._dataLinkRefs, plan._xrefRefs, plan._rasterRefs, plan._underlayRefs}.SelectMany(Function(r) r.Values).ToArray()
-        Assert.Equal(New Mode() {Mode.DataLink2, Mode.Xref, Mode.RasterImage, Mode.PdfUnderlay, Mode.DwfUnderlay, Mode.DgnUnderlay},
+        Assert.Equal(New Mode() {Mode.DataLink, Mode.Xref, Mode.RasterImage, Mode.PdfUnderlay, Mode.DwfUnderlay, Mode.DgnUnderlay},
                      refs.Select(Function(r) r.GetMode).ToArray())
         Assert.Equal({"Costs", "site", "logo", "sheet", "model", "map"}, refs.Select(Function(r) r.OriginalName))
         Dim extraction As ReferenceManager = info(1)

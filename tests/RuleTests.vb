@@ -87,7 +87,7 @@ Public Class RuleTests
     <Fact>
     Public Sub NeedsUpdate_CountsFlagsByKind()
         Dim loadKinds As Mode() = {Mode.Xref, Mode.RasterImage, Mode.PdfUnderlay, Mode.DgnUnderlay, Mode.DwfUnderlay, Mode.OtherUnderlay}
-        For Each kind As Mode In loadKinds.Concat({Mode.DataLink2, Mode.ExtractionFile, Mode.ExtractionFolder})
+        For Each kind As Mode In loadKinds.Concat({Mode.DataLink, Mode.ExtractionFile, Mode.ExtractionFolder})
             Dim loads As Boolean = loadKinds.Contains(kind)
             Dim xref As Boolean = kind = Mode.Xref
             Assert.False(Needs(kind, Sub(r)
