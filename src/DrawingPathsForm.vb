@@ -257,10 +257,10 @@ Partial Friend Class DrawingPathsForm
             .Cells(ColFixedName.Index).Value = pathObject.ReferenceName
 
             Call SetStatusWithOtherStuff(objRow, pathObject)
-            ' UpdatePathObjectsFromGrid skips writing the name back for IsExternal and the
+            ' UpdatePathObjectsFromGrid skips writing the name back for IsNameLocked and the
             ' path for UseRawPath under these same conditions. The lock and the write-back
             ' must stay in step.
-            If pathObject.IsExternal Then
+            If pathObject.IsNameLocked Then
                 .Cells(ColFixedName.Index).ReadOnly = True
             End If
             If pathObject.UseRawPath Then
@@ -281,12 +281,12 @@ Partial Friend Class DrawingPathsForm
     Private Sub SetStatusWithOtherStuff(ByVal row As DataGridViewRow, ByVal PathObject As ExternalReference)
 
         If PathObject.GetMode() = ExternalReference.ReferenceMode.Xref Then
-            row.Cells(ColAttach.Index).Value = IIf(PathObject.IsTemporary, TextResources.LoadText153(), TextResources.LoadText154())
-            If PathObject.IsDeferred = True Then
+            row.Cells(ColAttach.Index).Value = IIf(PathObject.IsAttached, TextResources.LoadText153(), TextResources.LoadText154())
+            If PathObject.IsUnloaded = True Then
                 row.Cells(ColAttach.Index).Value += TextResources.LoadText155()
             End If
         Else
-            If PathObject.IsDeferred = True Then
+            If PathObject.IsUnloaded = True Then
                 row.Cells(ColAttach.Index).Value = TextResources.LoadText156()
             Else
                 row.Cells(ColAttach.Index).Value = TextResources.LoadText157()
@@ -434,10 +434,10 @@ Partial Friend Class DrawingPathsForm
                     PathObject.FullPath = PathObject.OriginalPath
                     PathObject.ShouldBind = False
                     PathObject.ShouldReload = False
-                    PathObject.ShouldOverlay = False
+                    PathObject.ShouldBindInsert = False
                     PathObject.ShouldUnload = False
                     PathObject.ShouldErase = False
-                    PathObject.AttachAsOverlay = PathObject.IsTemporary
+                    PathObject.ShouldAttach = PathObject.IsAttached
                 Else
                     PathObject = CType(row.Tag, ExternalReference)
                     If Not PathObject.UseRawPath Then
@@ -449,7 +449,7 @@ Partial Friend Class DrawingPathsForm
                             PathObject.FullPath = strPath
                         End If
                     End If
-                    If Not PathObject.IsExternal Then
+                    If Not PathObject.IsNameLocked Then
                         Dim strName As String = Nothing
                         If row.Cells(ColFixedName.Index).Value IsNot Nothing Then
                             strName = row.Cells(ColFixedName.Index).Value.ToString
@@ -489,9 +489,9 @@ Partial Friend Class DrawingPathsForm
                 ' leaves relative paths untouched.
                 If blnToRelative Xor FilePathTool.PathIsRelative(Str) Then
                     If blnToRelative Then
-                        Str = FilePathTool.FixPath2Relative(Str, CStr(PathObject.GetBaseDirectory()), PathObject.PathFormat)
+                        Str = FilePathTool.FixPath2Relative(Str, PathObject.GetBaseDirectory(), PathObject.PathFormat)
                     Else
-                        Str = FilePathTool.FixPath2Abs(Str, CStr(PathObject.GetBaseDirectory()))
+                        Str = FilePathTool.FixPath2Abs(Str, PathObject.GetBaseDirectory())
                     End If
                     Dgr.Cells(ColFixedPath.Index).Value = Str
                     ' Re-check right away because the path cell has changed.
@@ -565,7 +565,7 @@ Partial Friend Class DrawingPathsForm
             Dim idx As Integer
             If FilePathTool.PathIsRelative(originalName) Then
                 originalName = FilePathTool.FixRelativePath2Abs(
-                    originalName, CStr(PathObject.GetBaseDirectory()), FilePathTool.RelativePathFormat.Dot)
+                    originalName, PathObject.GetBaseDirectory(), FilePathTool.RelativePathFormat.Dot)
             End If
 
             ' Everything from the first LoadText10 onward is cut before the existence check.
@@ -581,7 +581,7 @@ Partial Friend Class DrawingPathsForm
 
         Dim strSatus As String = TextResources.LoadText8()
         'SET STATUS
-        If PathObject.IsEnabled Then strSatus = TextResources.LoadText165()
+        If PathObject.IsUnused Then strSatus = TextResources.LoadText165()
 
         ' Must run before blnNameChanged is tested, because it builds the attach text and may
         ' clear the flag.
@@ -636,10 +636,10 @@ Partial Friend Class DrawingPathsForm
 
                 If PathObject.GetMode() = ExternalReference.ReferenceMode.Xref Then
                     'XREF
-                    If PathObject.IsTemporary <> PathObject.AttachAsOverlay Then
+                    If PathObject.IsAttached <> PathObject.ShouldAttach Then
                         blnNameChanged = False
                         Dim strToggle As String
-                        If PathObject.AttachAsOverlay Then
+                        If PathObject.ShouldAttach Then
                             strToggle = TextResources.LoadText172()
                         Else
                             strToggle = TextResources.LoadText173()
@@ -651,18 +651,18 @@ Partial Friend Class DrawingPathsForm
                     If PathObject.ShouldBind Then
                         blnNameChanged = False
                         row.Cells(ColAttach.Index).Value = row.Cells(ColAttach.Index).Value.ToString() & TextResources.LoadText174()
-                    ElseIf PathObject.ShouldOverlay Then
+                    ElseIf PathObject.ShouldBindInsert Then
                         blnNameChanged = False
                         row.Cells(ColAttach.Index).Value = row.Cells(ColAttach.Index).Value.ToString() & TextResources.LoadText175()
                     End If
                 End If
 
                 ' Reload takes precedence. Unload is shown only for references that are not
-                ' deferred.
+                ' unloaded already.
                 If PathObject.ShouldReload Then
                     blnNameChanged = False
                     row.Cells(ColAttach.Index).Value = row.Cells(ColAttach.Index).Value.ToString() & TextResources.LoadText176()
-                ElseIf Not PathObject.IsDeferred Then
+                ElseIf Not PathObject.IsUnloaded Then
                     If PathObject.ShouldUnload Then
                         blnNameChanged = False
                         row.Cells(ColAttach.Index).Value = row.Cells(ColAttach.Index).Value.ToString() & TextResources.LoadText177()
@@ -802,11 +802,11 @@ Partial Friend Class DrawingPathsForm
         If f3.clicked Is f3.ClearButton Then
             objXRef.ShouldErase = False
             objXRef.ShouldBind = False
-            objXRef.ShouldOverlay = False
+            objXRef.ShouldBindInsert = False
             objXRef.ShouldReload = False
             objXRef.ShouldUnload = False
-            ' Copying IsTemporary cancels any pending attach-type change.
-            objXRef.AttachAsOverlay = objXRef.IsTemporary
+            ' Copying IsAttached cancels any pending attach-type change.
+            objXRef.ShouldAttach = objXRef.IsAttached
 
         ElseIf f3.clicked Is f3.FindAndReplaceButton Then
 
@@ -825,11 +825,11 @@ Partial Friend Class DrawingPathsForm
             End If
 
         ElseIf f3.clicked Is f3.ChangeToAttachedButton Then
-            objXRef.AttachAsOverlay = True
+            objXRef.ShouldAttach = True
             objXRef.ShouldErase = False
 
         ElseIf f3.clicked Is f3.ChangeToOverlayButton Then
-            objXRef.AttachAsOverlay = False
+            objXRef.ShouldAttach = False
             objXRef.ShouldErase = False
 
         ElseIf f3.clicked Is f3.DetachButton Then
@@ -839,31 +839,31 @@ Partial Friend Class DrawingPathsForm
 
         ElseIf f3.clicked Is f3.BindButton Then
             objXRef.ShouldBind = True
-            objXRef.ShouldOverlay = False
+            objXRef.ShouldBindInsert = False
             objXRef.ShouldErase = False
             objXRef.ShouldUnload = False
             objXRef.ShouldReload = False
-            objXRef.AttachAsOverlay = objXRef.IsTemporary
+            objXRef.ShouldAttach = objXRef.IsAttached
 
         ElseIf f3.clicked Is f3.BindInsertButton Then
-            objXRef.ShouldOverlay = True
+            objXRef.ShouldBindInsert = True
             objXRef.ShouldBind = False
             objXRef.ShouldErase = False
             objXRef.ShouldUnload = False
             objXRef.ShouldReload = False
-            objXRef.AttachAsOverlay = objXRef.IsTemporary
+            objXRef.ShouldAttach = objXRef.IsAttached
 
         ElseIf f3.clicked Is f3.UnloadButton Then
             objXRef.ShouldUnload = True
             objXRef.ShouldReload = False
-            objXRef.ShouldOverlay = False
+            objXRef.ShouldBindInsert = False
             objXRef.ShouldBind = False
             objXRef.ShouldErase = False
 
         ElseIf f3.clicked Is f3.ReloadButton Then
             objXRef.ShouldUnload = False
             objXRef.ShouldReload = True
-            objXRef.ShouldOverlay = False
+            objXRef.ShouldBindInsert = False
             objXRef.ShouldBind = False
             objXRef.ShouldErase = False
 
@@ -883,7 +883,7 @@ Partial Friend Class DrawingPathsForm
 
             If FilePathTool.PathIsRelative(strOriginalPath) Then _
             strOriginalPath = FilePathTool.FixRelativePath2Abs(
-                    strOriginalPath, CStr(objXRef.GetBaseDirectory()), FilePathTool.RelativePathFormat.Dot)
+                    strOriginalPath, objXRef.GetBaseDirectory(), FilePathTool.RelativePathFormat.Dot)
 
             Dim strOriginalName As String = IO.Path.GetFileName(strOriginalPath)
             Dim strFileNameOnly As String = Path.GetFileNameWithoutExtension(strOriginalPath)
@@ -915,7 +915,7 @@ Partial Friend Class DrawingPathsForm
 
                 If FilePathTool.PathIsRelative(strcurrentPath) Then _
                 strcurrentPath = FilePathTool.FixRelativePath2Abs(
-                        strcurrentPath, CStr(objXRef.GetBaseDirectory()), FilePathTool.RelativePathFormat.Dot)
+                        strcurrentPath, objXRef.GetBaseDirectory(), FilePathTool.RelativePathFormat.Dot)
             End If
 
             Dim strFolder As String

@@ -21,20 +21,20 @@ Friend Class ExternalReference
     Public IsMissing As Boolean
     Public PathFormat As FilePathTool.RelativePathFormat
     Public OriginalName As String
-    Public IsExternal As Boolean
+    Public IsNameLocked As Boolean
     Public UseRawPath As Boolean
     Friend ActiveTransaction As Transaction
 
-    Public ReadOnly Property IsEnabled As Boolean
-    Public Property IsTemporary As Boolean
-    Public Property IsDeferred As Boolean
+    Public ReadOnly Property IsUnused As Boolean
+    Public Property IsAttached As Boolean
+    Public Property IsUnloaded As Boolean
     Public ReadOnly Property GetMode As ReferenceMode
     Public Property ShouldErase As Boolean
     Public Property ShouldUnload As Boolean
     Public Property ShouldReload As Boolean
     Public Property ShouldBind As Boolean
-    Public Property ShouldOverlay As Boolean
-    Public Property AttachAsOverlay As Boolean
+    Public Property ShouldBindInsert As Boolean
+    Public Property ShouldAttach As Boolean
 
     Public Enum ReferenceMode
         [Default]
@@ -81,36 +81,36 @@ Friend Class ExternalReference
         End Select
     End Function
 
-    Public ReadOnly Property GetBaseDirectory()
+    Public ReadOnly Property GetBaseDirectory() As String
         Get
             Return System.IO.Path.GetDirectoryName(Host._filePath)
         End Get
     End Property
 
-    Public Sub New(originalFileName As String, originalRefName As String, originalDynamicMatch As Boolean, originalIsUrl As Boolean, _
-                   rhandle As String, actFixType As ReferenceMode, _
-                   d As ReferenceManager, _
-                   Optional relFN As FilePathTool.RelativePathFormat = FilePathTool.RelativePathFormat.Dot, _
-                   Optional usePAN As Boolean = False, _
-                   Optional isUnloaded As Boolean = False, _
-                   Optional unloading As Boolean = False _
+    Public Sub New(originalFileName As String, originalRefName As String, nameLocked As Boolean, unused As Boolean, _
+                   rhandle As String, kind As ReferenceMode, _
+                   manager As ReferenceManager, _
+                   Optional format As FilePathTool.RelativePathFormat = FilePathTool.RelativePathFormat.Dot, _
+                   Optional rawPath As Boolean = False, _
+                   Optional attached As Boolean = False, _
+                   Optional unloaded As Boolean = False _
                    )
 
-        PathFormat = relFN
-        Host = d
+        PathFormat = format
+        Host = manager
         HandleText = rhandle
         OriginalPath = originalFileName
         OriginalName = originalRefName
-        IsExternal = originalDynamicMatch
-        IsEnabled = originalIsUrl
+        IsNameLocked = nameLocked
+        IsUnused = unused
         ReferenceName = originalRefName
-        UseRawPath = usePAN
-        IsTemporary = isUnloaded
-        ' The target overlay state starts equal to the current one, so NeedsUpdate sees no
-        ' change here until a caller sets AttachAsOverlay.
-        AttachAsOverlay = IsTemporary
-        IsDeferred = unloading
-        GetMode = actFixType
+        UseRawPath = rawPath
+        IsAttached = attached
+        ' The target attach state starts equal to the current one, so NeedsUpdate sees no
+        ' change here until a caller sets ShouldAttach.
+        ShouldAttach = IsAttached
+        IsUnloaded = unloaded
+        GetMode = kind
         If UseRawPath Then 'Do not apply this treatment if you need use absolute path
             FullPath = OriginalPath
             Exit Sub
@@ -119,23 +119,23 @@ Friend Class ExternalReference
         Dim folderOfActual As String = GetBaseDirectory
 
         Dim theFilePath As String = OriginalPath
-        Dim OoldFN As String = TextResources.LoadText8()
-        Dim locatorOfDependencies As Integer = theFilePath.IndexOf(TextResources.LoadText10())
-        If locatorOfDependencies >= 0 Then 'Get file path without any other attached portions of a complex path.
-            OoldFN = theFilePath.Substring(locatorOfDependencies)
-            theFilePath = theFilePath.Substring(0, locatorOfDependencies)
+        Dim pathTail As String = TextResources.LoadText8()
+        Dim tailStart As Integer = theFilePath.IndexOf(TextResources.LoadText10())
+        If tailStart >= 0 Then 'Get file path without any other attached portions of a complex path.
+            pathTail = theFilePath.Substring(tailStart)
+            theFilePath = theFilePath.Substring(0, tailStart)
         End If
         ' True when the cut path is relative. In that case the absolute result is turned back
         ' into a relative path in PathFormat, so a relative link stays relative and an
         ' absolute link stays absolute.
-        Dim newFNIsAbsolute As Boolean = FilePathTool.PathIsRelative(theFilePath)
+        Dim wasRelative As Boolean = FilePathTool.PathIsRelative(theFilePath)
 
         FullPath = FilePathTool.FixPath2Abs(theFilePath, folderOfActual)
 
-        If newFNIsAbsolute Then
+        If wasRelative Then
             FullPath = FilePathTool.FixPath2Relative(FullPath, folderOfActual, PathFormat)
         End If
-        FullPath = FullPath & OoldFN 'Append extra path informations back to this path
+        FullPath = FullPath & pathTail 'Append extra path informations back to this path
 
     End Sub
 
@@ -156,13 +156,13 @@ Friend Class ExternalReference
         If GetMode <> ReferenceMode.DataLink AndAlso GetMode <> ReferenceMode.ExtractionFile AndAlso GetMode <> ReferenceMode.ExtractionFolder AndAlso GetMode <> ReferenceMode.[Default] Then
             If GetMode = ReferenceMode.Xref Then
                 If ShouldBind = True Then Return True
-                If ShouldOverlay = True Then Return True
-                If IsTemporary <> AttachAsOverlay Then Return True
+                If ShouldBindInsert = True Then Return True
+                If IsAttached <> ShouldAttach Then Return True
                 If ShouldReload = True Then Return True
-                If IsDeferred = False AndAlso ShouldUnload = True Then Return True
+                If IsUnloaded = False AndAlso ShouldUnload = True Then Return True
             Else
                 If ShouldReload = True Then Return True
-                If IsDeferred = False AndAlso ShouldUnload = True Then Return True
+                If IsUnloaded = False AndAlso ShouldUnload = True Then Return True
             End If
         End If
 
@@ -239,24 +239,24 @@ Friend Class ExternalReference
             Else
                 StatusMessage = TextResources.LoadText8()
 
-                If bTR.IsFromOverlayReference <> Not (AttachAsOverlay) Then
+                If bTR.IsFromOverlayReference <> Not (ShouldAttach) Then
                     Try
-                        SetIsFromOverlayReference(bTR, Not (AttachAsOverlay))
+                        SetIsFromOverlayReference(bTR, Not (ShouldAttach))
                     Catch : End Try
-                    If bTR.IsFromOverlayReference = Not (AttachAsOverlay) Then
+                    If bTR.IsFromOverlayReference = Not (ShouldAttach) Then
                         StatusMessage &= TextResources.LoadText13()
                     Else
                         StatusMessage &= TextResources.LoadText14()
                     End If
                 End If
 
-                ' The host database is kept here for the ReloadXrefs and BindXrefs calls
-                ' below.
-                Dim OriginalBlockTable As Database = bTR.Database
+                ' The host database is kept here for the ReloadXrefs, layer rename and BindXrefs
+                ' steps below.
+                Dim hostDatabase As Database = bTR.Database
 
                 ' Binding needs a loaded, resolved reference, so an unloaded or unresolved one
                 ' is reloaded first.
-                If (ShouldBind Or ShouldOverlay) AndAlso (bTR.IsUnloaded Or bTR.IsResolved = False) Then
+                If (ShouldBind Or ShouldBindInsert) AndAlso (bTR.IsUnloaded Or bTR.IsResolved = False) Then
                     ShouldReload = True
                 End If
 
@@ -268,11 +268,11 @@ Friend Class ExternalReference
                     ' bind follows, or clearing IsUnloaded. Reload errors are ignored, so a
                     ' failed bind reports its own exception.
                     bTR.IsUnloaded = True
-                    If (ShouldBind Or ShouldOverlay) Then
+                    If (ShouldBind Or ShouldBindInsert) Then
                         Try
                             Dim bTRcs As New ObjectIdCollection
-                            bTRcs.Add(CType(bTR, DBObject).Id)
-                            OriginalBlockTable.ReloadXrefs(bTRcs)
+                            bTRcs.Add(bTR.Id)
+                            hostDatabase.ReloadXrefs(bTRcs)
                         Catch ex As Exception
                         End Try
                     Else
@@ -281,28 +281,25 @@ Friend Class ExternalReference
                     StatusMessage &= TextResources.LoadText16()
                 End If
 
-                IsTemporary = Not (bTR.IsFromOverlayReference)
+                IsAttached = Not (bTR.IsFromOverlayReference)
 
-                ' After this point IsTemporary and IsDeferred hold the record's real state,
+                ' After this point IsAttached and IsUnloaded hold the record's real state,
                 ' not the requested one.
-                IsDeferred = bTR.IsUnloaded 'Change input to current status.
+                IsUnloaded = bTR.IsUnloaded 'Change input to current status.
                 If bTR.PathName.ToLower <> FullPath.ToLower Then
                     bTR.PathName = FullPath
                     StatusMessage &= TextResources.LoadText17()
                 End If
                 If ReferenceName <> TextResources.LoadText8() AndAlso bTR.Name <> ReferenceName Then
 
-                    Dim xrefDatabase As Database
                     Dim origName As String
-                    ' Layers are renamed in the host database, which holds the xref-dependent
-                    ' layers.
-                    xrefDatabase = bTR.Database
                     origName = bTR.Name
                     bTR.Name = ReferenceName
                     StatusMessage &= TextResources.LoadText18()
-                    ' update the corresponding layers
-                    If xrefDatabase IsNot Nothing Then
-                        With New JTBW_AutoCAD.AcadDrawing(xrefDatabase, JTBW_AutoCAD.Commons1.NewTrans(bTR.Database))
+                    ' update the corresponding layers in the host database, which holds the
+                    ' xref-dependent layers
+                    If hostDatabase IsNot Nothing Then
+                        With New JTBW_AutoCAD.AcadDrawing(hostDatabase, JTBW_AutoCAD.Commons1.NewTrans(hostDatabase))
                             Using .Transaction
                                 Try
                                     Dim myLayer As LayerTable = .Layers(OpenMode.ForRead)
@@ -324,12 +321,12 @@ Friend Class ExternalReference
                     End If
                 End If
 
-                If ShouldBind Or ShouldOverlay Then
+                If ShouldBind Or ShouldBindInsert Then
                     Dim bTRcs As New ObjectIdCollection
-                    bTRcs.Add(CType(bTR, DBObject).Id)
-                    ' The second argument chooses insert-style binding when ShouldOverlay is
+                    bTRcs.Add(bTR.Id)
+                    ' The second argument chooses insert-style binding when ShouldBindInsert is
                     ' set. ShouldBind gives a normal bind.
-                    OriginalBlockTable.BindXrefs(bTRcs, ShouldOverlay)
+                    hostDatabase.BindXrefs(bTRcs, ShouldBindInsert)
                     If ShouldBind Then
                         StatusMessage &= TextResources.LoadText20()
                     Else
@@ -375,7 +372,7 @@ Friend Class ExternalReference
                 End If
 
                 ' Records whether the image is loaded before the path and name change.
-                IsDeferred = Not aRef.IsLoaded
+                IsUnloaded = Not aRef.IsLoaded
 
                 Try
                     aRef.SourceFileName = FullPath
@@ -387,7 +384,7 @@ Friend Class ExternalReference
                     ' The handle text is read again after the rename.
                     HandleText = aRef.Handle.ToString
                 End If
-                If Not aRef.IsLoaded AndAlso Not IsDeferred Then
+                If Not aRef.IsLoaded AndAlso Not IsUnloaded Then
                     Try
                         aRef.Load()
                         aRef.OpenImage()
@@ -437,7 +434,7 @@ Friend Class ExternalReference
                 End If
 
                 ' Records whether the underlay is loaded after the reload step.
-                IsDeferred = Not aRef.Loaded
+                IsUnloaded = Not aRef.Loaded
 
                 Try
                     aRef.SourceFileName = FullPath
@@ -465,12 +462,12 @@ Friend Class ExternalReference
     End Function
 
     ''' <summary>Fixes a data extraction file reference.</summary>
-    Public Function ApplyToDxFile(aREf As Autodesk.AutoCAD.DataExtraction.DxFileReference) As Boolean
+    Public Function ApplyToDxFile(aRef As Autodesk.AutoCAD.DataExtraction.DxFileReference) As Boolean
 
         Try
             ' This does not call NeedsUpdate, so the path is always written. The first
             ' argument is the root of FullPath.
-            aREf.[Set](System.IO.Path.GetPathRoot(Me.FullPath), Me.FullPath)
+            aRef.[Set](System.IO.Path.GetPathRoot(Me.FullPath), Me.FullPath)
             StatusMessage = TextResources.LoadText12()
             Return True
         Catch ex As Exception

@@ -424,10 +424,10 @@ Friend Class ReferenceManager
 
                     If fr.ApplyToBlock(modBr) Then
                         doOverwriteDrawing = True
-                        ' Bound, overlaid or unloaded xrefs are not reloaded. Erased ones and ones
+                        ' Bound, bind-inserted or unloaded xrefs are not reloaded. Erased ones and ones
                         ' that were already unloaded are not reloaded either.
                         If fr.ShouldBind Or
-                            fr.ShouldOverlay Then
+                            fr.ShouldBindInsert Then
                         ElseIf fr.ShouldUnload Then
                         Else
                             If fr.ShouldErase OrElse

@@ -378,7 +378,7 @@ Public Class md_Commands
                             ' before checking that they exist.
                             If aRecord.IsPathRelative() Then
                                 patch2full2 = FilePathTool.FixRelativePath2Abs(aRecord.FullPath,
-                                                               CStr(aRecord.GetBaseDirectory()),
+                                                               aRecord.GetBaseDirectory(),
                                                                aRecord.PathFormat)
                             Else
                                 patch2full2 = aRecord.FullPath

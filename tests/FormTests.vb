@@ -98,11 +98,11 @@ Public Class FormTests
         Return button
     End Function
 
-    ''' <summary>The pending flags: Erase, Unload, Reload, Bind, bind Insert (ShouldOverlay), Attach (AttachAsOverlay).</summary>
+    ''' <summary>The pending flags: Erase, Unload, Reload, Bind, bind Insert (ShouldBindInsert), Attach (ShouldAttach).</summary>
     Private Shared Function Flags(row As DataGridViewRow) As String
         Dim x As ExternalReference = CType(row.Tag, ExternalReference)
         Return If(x.ShouldErase, "E", "") & If(x.ShouldUnload, "U", "") & If(x.ShouldReload, "R", "") &
-               If(x.ShouldBind, "B", "") & If(x.ShouldOverlay, "I", "") & If(x.AttachAsOverlay, "A", "")
+               If(x.ShouldBind, "B", "") & If(x.ShouldBindInsert, "I", "") & If(x.ShouldAttach, "A", "")
     End Function
 
     <Fact>

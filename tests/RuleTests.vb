@@ -77,9 +77,9 @@ Public Class RuleTests
         Assert.Equal(root & "\ab", FileOperations.ResolveDestinationPath("..\..\ab", base))
     End Sub
 
-    ''' <summary>Whether a reference of that kind (attached, loaded unless deferred) needs an update after the change.</summary>
-    Private Shared Function Needs(kind As Mode, change As Action(Of ExternalReference), Optional deferred As Boolean = False) As Boolean
-        Dim item As New ExternalReference("a.png", "a", False, False, "1", kind, Nothing, Format.Dot, True, True, deferred)
+    ''' <summary>Whether a reference of that kind (attached; loaded unless unloaded is set) needs an update after the change.</summary>
+    Private Shared Function Needs(kind As Mode, change As Action(Of ExternalReference), Optional unloaded As Boolean = False) As Boolean
+        Dim item As New ExternalReference("a.png", "a", False, False, "1", kind, Nothing, Format.Dot, True, True, unloaded)
         change(item)
         Return item.NeedsUpdate()
     End Function
@@ -96,9 +96,9 @@ Public Class RuleTests
             Assert.Equal(loads, Needs(kind, Sub(r) r.ShouldReload = True))
             Assert.Equal(loads, Needs(kind, Sub(r) r.ShouldUnload = True))
             Assert.False(Needs(kind, Sub(r) r.ShouldUnload = True, True), kind.ToString())
-            Assert.Equal(xref, Needs(kind, Sub(r) r.AttachAsOverlay = False))
+            Assert.Equal(xref, Needs(kind, Sub(r) r.ShouldAttach = False))
             Assert.Equal(xref, Needs(kind, Sub(r) r.ShouldBind = True))
-            Assert.Equal(xref, Needs(kind, Sub(r) r.ShouldOverlay = True))
+            Assert.Equal(xref, Needs(kind, Sub(r) r.ShouldBindInsert = True))
         Next
         ' Path and name: case does not count; an empty target falls back to the original.
         Assert.False(Needs(Mode.RasterImage, Sub(r) r.FullPath = "A.PNG"))

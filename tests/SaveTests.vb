@@ -100,12 +100,12 @@ Public Class SaveTests
         ' The flags as frmEdit's Detach, Overlay, Attach, Unload, Reload, Bind and Bind insert set them.
         Using form As DrawingPathsForm = Ok(Sub(f)
                                                 Ref(f, "x1").ShouldErase = True
-                                                Ref(f, "x2").AttachAsOverlay = False
-                                                Ref(f, "x3").AttachAsOverlay = True
+                                                Ref(f, "x2").ShouldAttach = False
+                                                Ref(f, "x3").ShouldAttach = True
                                                 Ref(f, "x4").ShouldUnload = True
                                                 Ref(f, "x5").ShouldReload = True
                                                 Ref(f, "x6").ShouldBind = True
-                                                Ref(f, "x7").ShouldOverlay = True
+                                                Ref(f, "x7").ShouldBindInsert = True
                                                 Ref(f, "img").ShouldErase = True
                                                 Ref(f, "und").ShouldErase = True
                                                 Ref(f, "und2").ShouldReload = True
@@ -151,7 +151,7 @@ Public Class SaveTests
         Assert.False(IO.File.Exists(Path.ChangeExtension(file, ".bak")))
         Dim loaded As ReferenceManager = New ReferenceManager(file)
         Assert.Equal("b.dwg", loaded._xrefRefs("1A").OriginalPath)
-        Assert.True(loaded._xrefRefs("2A").IsDeferred) ' the unloaded xref is not reloaded
+        Assert.True(loaded._xrefRefs("2A").IsUnloaded) ' the unloaded xref is not reloaded
     End Sub
 
     <Fact>
