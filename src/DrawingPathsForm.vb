@@ -328,7 +328,7 @@ Partial Friend Class DrawingPathsForm
         ' rows are reset.
         UpdatePathObjectsFromGrid()
         ' Reset before the run and read again after it to decide whether to show LoadText163.
-        ReferenceManager.ValidationDisabled = False
+        ReferenceManager.UnderlayRenamed = False
 
         For Each drawing As ReferenceManager In Me.objDrawings
             progressCount += 1
@@ -370,7 +370,7 @@ Partial Friend Class DrawingPathsForm
         Call LoadDrawings(Me.objDrawings, True)
 
         'FORM STAYS OPENED BUT EVERYTHING ELSE IS LOCKED.
-        If ReferenceManager.ValidationDisabled Then MessageBoxX.Show(TextResources.LoadText163(), False, False, False)
+        If ReferenceManager.UnderlayRenamed Then MessageBoxX.Show(TextResources.LoadText163(), False, False, False)
         ' Pairs with Lock(False) at the start of the handler.
         MessageBoxX.Release(Nothing)
         Me.Enabled = True

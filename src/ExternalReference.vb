@@ -445,7 +445,7 @@ Friend Class ExternalReference
                 If ReferenceName <> TextResources.LoadText8() AndAlso ReferenceName.ToUpper <> OriginalName.ToUpper Then
                     AllXPaths.RenameTo(ReferenceName, aRef)
                     HandleText = aRef.Handle.ToString
-                    ReferenceManager.ValidationDisabled = True
+                    ReferenceManager.UnderlayRenamed = True
                 End If
 
                 If StatusMessage = TextResources.LoadText8() Then

@@ -27,7 +27,7 @@ Friend Class ReferenceManager
     Public _loadError As String
     Public _saveResult As String
 
-    Friend Shared Property ValidationDisabled As Boolean
+    Friend Shared Property UnderlayRenamed As Boolean
 
     Public ReadOnly Property OriginalVersion As DwgVersion
     Public Property SaveVersion As DwgVersion
@@ -58,7 +58,7 @@ Friend Class ReferenceManager
     ''' Returns True when the file cannot be opened for exclusive reading for any reason, including
     ''' a missing file. Returns False only after such an open succeeds.
     ''' </summary>
-    Private Shared Function midConnOpen(nm As String) As Boolean
+    Private Shared Function IsFileLocked(nm As String) As Boolean
         Try
             Dim fs As FileStream = File.Open( _
                 nm, FileMode.Open, FileAccess.Read, FileShare.None)
@@ -122,7 +122,7 @@ Friend Class ReferenceManager
         Dim doc As Document = Nothing
         ' This runs before the drawing is opened here, so it reports the file's state before this
         ' add-in touches it.
-        Dim filelocked As Boolean = midConnOpen(fn)
+        Dim filelocked As Boolean = IsFileLocked(fn)
 
         Try
             mDatabase = OpenDwgAsHiddenDatabase(fn, doc)
@@ -141,9 +141,9 @@ Friend Class ReferenceManager
             Return
         End If
 
-        Dim skDoc As DocumentLock = Nothing
+        Dim docLock As DocumentLock = Nothing
         If doc IsNot Nothing Then
-            skDoc = doc.LockDocument
+            docLock = doc.LockDocument
         End If
 
         Using trans As Transaction = mDatabase. _
@@ -288,8 +288,8 @@ Friend Class ReferenceManager
 
         ' When the drawing is open in the editor, only the lock is released and the database is
         ' left to its document. A database opened without a document is disposed here.
-        If skDoc IsNot Nothing Then
-            skDoc.Dispose()
+        If docLock IsNot Nothing Then
+            docLock.Dispose()
         Else
             mDatabase.Dispose()
         End If
@@ -363,9 +363,9 @@ Friend Class ReferenceManager
             Return
         End Try
 
-        Dim skDoc As DocumentLock = Nothing
+        Dim docLock As DocumentLock = Nothing
         If doc IsNot Nothing Then
-            skDoc = doc.LockDocument
+            docLock = doc.LockDocument
         End If
 
         Dim trans As Transaction = mDatabase.
@@ -396,7 +396,7 @@ Friend Class ReferenceManager
             Dim xrefsToReload As ObjectIdCollection = New ObjectIdCollection
             Dim underlaysToReload As ObjectIdCollection = New ObjectIdCollection
 
-            Dim doDetachXref As Boolean
+            Dim dataLinksChanged As Boolean
 
             For Each d As DataLink In mDataLinks
                 Try
@@ -406,9 +406,9 @@ Friend Class ReferenceManager
                     Dim dd As DataLink = CType(trans.GetObject(d.ObjectId, OpenMode.ForWrite), DataLink)
                     If fr.ApplyToDataLink(dd) Then
                         doOverwriteDrawing = True
-                        ' doDetachXref is set only by data links, and it decides whether
-                        ' DoDataLinksUpdate runs.
-                        doDetachXref = True
+                        ' Only data links set this, and it decides whether DoDataLinksUpdate
+                        ' runs.
+                        dataLinksChanged = True
                     End If
                 Catch ex1 As System.Exception
                     ThisEditor.WriteMessage(TextResources.LoadText42() + ex1.Message)
@@ -443,20 +443,20 @@ Friend Class ReferenceManager
             Next
 
 
-            Dim xr As RasterImageDef
+            Dim imageDef As RasterImageDef
             For Each k As DictionaryEntry In mImageDefs.Keys
-                xr = mImageDefs(key:=k)
+                imageDef = mImageDefs(key:=k)
                 Try
                     Dim fr As ExternalReference =
                         Me._rasterRefs(
-                            xr.Handle.ToString)
+                            imageDef.Handle.ToString)
 
                     ' The entry is taken out before the change and put back under the same key
                     ' only after it succeeds, so a raster image whose update throws drops out of
                     ' _rasterRefs.
                     Me._rasterRefs.Remove(fr.HandleText)
                     Dim ird As RasterImageDef =
-                        CType(trans.GetObject(xr.ObjectId, OpenMode.ForWrite),
+                        CType(trans.GetObject(imageDef.ObjectId, OpenMode.ForWrite),
                               RasterImageDef)
 
                     If fr.ApplyToRasterImage(ird, k) Then
@@ -502,7 +502,7 @@ Friend Class ReferenceManager
             ' Nothing is committed or saved unless at least one reference changed.
             If doOverwriteDrawing Then
 
-                If doDetachXref Then
+                If dataLinksChanged Then
                     Try
                         DoDataLinksUpdate()
                     Catch
@@ -513,7 +513,7 @@ Friend Class ReferenceManager
 
                 ' Reloading happens only for a drawing open in the editor. Reload errors are
                 ' ignored, and the changes are committed anyway.
-                If skDoc IsNot Nothing Then
+                If docLock IsNot Nothing Then
                     If xrefsToReload.Count > 0 Then
                         Try
                             mDatabase.ReloadXrefs(xrefsToReload)
@@ -540,8 +540,8 @@ Friend Class ReferenceManager
 
         ' A drawing open in the editor is not saved to disk here. It is only regenerated, and the
         ' result text says whether it changed.
-        If skDoc IsNot Nothing Then
-            skDoc.Dispose()
+        If docLock IsNot Nothing Then
+            docLock.Dispose()
             doc.Editor.Regen()
             If doOverwriteDrawing Then
                 _saveResult = TextResources.LoadText46()
@@ -634,11 +634,10 @@ Friend Class ReferenceManager
         Next
 
         If doOverwriteFile Then
-            Dim ddd As DataExtraction.DxExtractionSettings
-            ddd = CType(dxFile, DataExtraction.DxExtractionSettings)
+            Dim dxSettings As DataExtraction.DxExtractionSettings = CType(dxFile, DataExtraction.DxExtractionSettings)
 
             Try
-                ddd.Save(_filePath)
+                dxSettings.Save(_filePath)
                 _saveResult = TextResources.LoadText48()
             Catch ex As System.Exception
                 _saveResult = ex.Message
