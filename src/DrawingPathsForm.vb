@@ -108,24 +108,24 @@ Partial Friend Class DrawingPathsForm
 
             ' The order of these six loops sets the order of each drawing's rows in the paths
             ' grid.
-            For Each RefPath As ExternalReference In Drawing._dataLinkRefs.Values
-                newDrawingRows.Add(NewFilePathRow(RefPath))
+            For Each dataLinkRef As ExternalReference In Drawing._dataLinkRefs.Values
+                newDrawingRows.Add(NewFilePathRow(dataLinkRef))
             Next
-            For Each EmbedRefPath As ExternalReference In Drawing._xrefRefs.Values
-                newDrawingRows.Add(NewFilePathRow(EmbedRefPath))
+            For Each xrefRef As ExternalReference In Drawing._xrefRefs.Values
+                newDrawingRows.Add(NewFilePathRow(xrefRef))
             Next
-            For Each DgnRef As ExternalReference In Drawing._rasterRefs.Values
-                newDrawingRows.Add(NewFilePathRow(DgnRef))
+            For Each rasterRef As ExternalReference In Drawing._rasterRefs.Values
+                newDrawingRows.Add(NewFilePathRow(rasterRef))
             Next
-            For Each MatRef As ExternalReference In Drawing._underlayRefs.Values
-                newDrawingRows.Add(NewFilePathRow(MatRef))
+            For Each underlayRef As ExternalReference In Drawing._underlayRefs.Values
+                newDrawingRows.Add(NewFilePathRow(underlayRef))
             Next
-            For Each LtRef As ExternalReference In Drawing._extractionRefs.Values
-                newDrawingRows.Add(NewFilePathRow(LtRef))
+            For Each extractionRef As ExternalReference In Drawing._extractionRefs.Values
+                newDrawingRows.Add(NewFilePathRow(extractionRef))
             Next
 
-            For Each TableLink As ExternalReference In Drawing._settingsRefs.Values
-                newDrawingRows.Add(NewFilePathRow(TableLink))
+            For Each settingsRef As ExternalReference In Drawing._settingsRefs.Values
+                newDrawingRows.Add(NewFilePathRow(settingsRef))
             Next
 
             ' After a run, rows of drawings whose _saveResult equals LoadText8 are hidden.
@@ -157,7 +157,7 @@ Partial Friend Class DrawingPathsForm
         End If
         ' Must run after the rows exist, because the cells made read-only in NewFilePathRow
         ' need the locked style too.
-        OtherStatus4ReadOnly()
+        LockReadOnlyCells()
 
 
         ' The undo list and the handler start only after filling, so the initial fill cannot
@@ -169,7 +169,7 @@ Partial Friend Class DrawingPathsForm
         ColFixedPath.AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
         ' The width read after autosizing is restored at the end with autosize turned off. The
         ' column then fits the filled paths but stays resizable.
-        Dim currentWidth As Single = ColFixedPath.Width
+        Dim currentWidth As Integer = ColFixedPath.Width
         _isFillingData = False
 
         Dim visibles, Invisibles As Integer
@@ -188,11 +188,11 @@ Partial Friend Class DrawingPathsForm
         TabControl_SelectedIndexChanged(Nothing, Nothing)
         objSpreadSheet.ZebraThis(True)
         ColFixedPath.AutoSizeMode = DataGridViewAutoSizeColumnMode.NotSet
-        ColFixedPath.Width = CInt(currentWidth)
+        ColFixedPath.Width = currentWidth
 
     End Sub
 
-    Private Sub OtherStatus4ReadOnly()
+    Private Sub LockReadOnlyCells()
         'APPLY THE LOCKED STYLE TO READ-ONLY CELLS.
 
         For Each row As DataGridViewRow In DgvFilePaths.Rows
@@ -256,7 +256,7 @@ Partial Friend Class DrawingPathsForm
             .Cells(ColObjectName.Index).Value = pathObject.OriginalName
             .Cells(ColFixedName.Index).Value = pathObject.ReferenceName
 
-            Call SetStatusWithOtherStuff(objRow, pathObject)
+            Call SetAttachStatus(objRow, pathObject)
             ' UpdatePathObjectsFromGrid skips writing the name back for IsNameLocked and the
             ' path for UseRawPath under these same conditions. The lock and the write-back
             ' must stay in step.
@@ -268,7 +268,7 @@ Partial Friend Class DrawingPathsForm
             End If
 
             ' Tag holds the ExternalReference. FixPath, cmdBatch, UpdatePathObjectsFromGrid
-            ' and Apply_Edit_Stuff2PathObject all read it back from here.
+            ' and ApplyEdit all read it back from here.
             .Tag = pathObject
         End With
         Return objRow
@@ -278,7 +278,7 @@ Partial Friend Class DrawingPathsForm
     ''' Overwrites the attach cell with the base text. The ByRef overload calls this first and
     ''' then appends its pending actions.
     ''' </summary>
-    Private Sub SetStatusWithOtherStuff(ByVal row As DataGridViewRow, ByVal PathObject As ExternalReference)
+    Private Sub SetAttachStatus(ByVal row As DataGridViewRow, ByVal PathObject As ExternalReference)
 
         If PathObject.GetMode() = ExternalReference.ReferenceMode.Xref Then
             row.Cells(ColAttach.Index).Value = IIf(PathObject.IsAttached, TextResources.LoadText153(), TextResources.LoadText154())
@@ -303,7 +303,7 @@ Partial Friend Class DrawingPathsForm
     ''' Handles CancelButton. After a run this is the only button left enabled, so it is the way
     ''' to leave.
     ''' </summary>
-    Private Sub OK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CancelButton.Click
+    Private Sub CancelButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CancelButton.Click
         Me.Close()
     End Sub
 
@@ -322,7 +322,7 @@ Partial Friend Class DrawingPathsForm
 
         ' Unless licensed or SkipPrompts is set, the loop stops on the 11th drawing. With 25
         ' drawings, 10 are processed and the 11th only shows in the progress text.
-        Dim IsAsking As Boolean = md_Commands.IsLicensed()
+        Dim isLicensed As Boolean = md_Commands.IsLicensed()
 
         ' Must run before any drawing is processed, so grid edits reach the objects and hidden
         ' rows are reset.
@@ -342,7 +342,7 @@ Partial Friend Class DrawingPathsForm
                     CInt(progressCount / Me.objDrawings.Count * 100))
             End If
 
-            If Not md_Commands.SkipPrompts AndAlso Not IsAsking AndAlso progressCount > 10 Then
+            If Not md_Commands.SkipPrompts AndAlso Not isLicensed AndAlso progressCount > 10 Then
                 MessageBox.Show(TextResources.LoadText160())
                 Exit For
             End If
@@ -474,42 +474,40 @@ Partial Friend Class DrawingPathsForm
         ' One handler serves both buttons. The sender picks the direction.
         Dim blnToRelative As Boolean = eventSender Is Me.ToRelativeButton
 
-        Dim blnUseProject As Boolean
+        Dim blnSkippedDx As Boolean
         For Each Dgr As DataGridViewRow In arrRows
             ' Rows of IsDxExtraction drawings are never converted. One message after the loop
             ' reports that some were skipped when converting to relative.
             If Dgr IsNot objSpreadSheet.filterrow AndAlso Not Dgr.IsNewRow Then
                 Dim PathObject As ExternalReference = TryCast(Dgr.Tag, ExternalReference)
                 If PathObject.Host.IsDxExtraction Then
-                    If blnToRelative Then blnUseProject = True
+                    If blnToRelative Then blnSkippedDx = True
                     Continue For
                 End If
-                Dim Str As String = Dgr.Cells(ColFixedPath.Index).Value.ToString
+                Dim strPath As String = Dgr.Cells(ColFixedPath.Index).Value.ToString
                 ' Only paths not already in the target form change, so converting to relative
                 ' leaves relative paths untouched.
-                If blnToRelative Xor FilePathTool.PathIsRelative(Str) Then
+                If blnToRelative Xor FilePathTool.PathIsRelative(strPath) Then
                     If blnToRelative Then
-                        Str = FilePathTool.FixPath2Relative(Str, PathObject.GetBaseDirectory(), PathObject.PathFormat)
+                        strPath = FilePathTool.FixPath2Relative(strPath, PathObject.GetBaseDirectory(), PathObject.PathFormat)
                     Else
-                        Str = FilePathTool.FixPath2Abs(Str, PathObject.GetBaseDirectory())
+                        strPath = FilePathTool.FixPath2Abs(strPath, PathObject.GetBaseDirectory())
                     End If
-                    Dgr.Cells(ColFixedPath.Index).Value = Str
+                    Dgr.Cells(ColFixedPath.Index).Value = strPath
                     ' Re-check right away because the path cell has changed.
                     FixPath(Dgr)
                 End If
             End If
         Next
 
-        If blnUseProject Then
+        If blnSkippedDx Then
             MessageBox.Show(TextResources.LoadText164(), My.Application.Info.CompanyName)
         End If
 
     End Sub
 
     ''' <summary>
-    ''' Recomputes the highlights and the status of one row. originalName holds the fixed path,
-    ''' parentDrawing the existing path, objectName the original name and objectPath the fixed
-    ''' name.
+    ''' Recomputes the highlights and the status of one row.
     ''' </summary>
     Private Sub FixPath(ByVal row As DataGridViewRow)
 
@@ -517,96 +515,96 @@ Partial Friend Class DrawingPathsForm
 
         If PathObject Is Nothing Then Exit Sub
 
-        Dim originalName, parentDrawing, objectName, objectPath As String
-        Dim blnNameChanged, blnFileMissingOrWrong As Boolean
+        Dim fixedPath, existingPath, originalName, fixedName As String
+        Dim blnUnchanged, blnFileMissingOrWrong As Boolean
 
+        fixedPath = TextResources.LoadText8()
+        existingPath = TextResources.LoadText8()
         originalName = TextResources.LoadText8()
-        parentDrawing = TextResources.LoadText8()
-        objectName = TextResources.LoadText8()
-        objectPath = TextResources.LoadText8()
+        fixedName = TextResources.LoadText8()
 
         ' The existing path and object name are read without a guard. The fixed cells may be
         ' empty and then fall back to them.
-        parentDrawing = row.Cells(ColExistingPath.Index).Value.ToString
-        objectName = row.Cells(ColObjectName.Index).Value.ToString
+        existingPath = row.Cells(ColExistingPath.Index).Value.ToString
+        originalName = row.Cells(ColObjectName.Index).Value.ToString
         Try
-            originalName = row.Cells(ColFixedPath.Index).Value.ToString
+            fixedPath = row.Cells(ColFixedPath.Index).Value.ToString
         Catch
         End Try
         Try
-            objectPath = row.Cells(ColFixedName.Index).Value.ToString
+            fixedName = row.Cells(ColFixedName.Index).Value.ToString
         Catch
         End Try
 
-        If originalName = TextResources.LoadText8() Then originalName = parentDrawing
-        If objectPath = TextResources.LoadText8() Then objectPath = objectName
+        If fixedPath = TextResources.LoadText8() Then fixedPath = existingPath
+        If fixedName = TextResources.LoadText8() Then fixedName = originalName
 
         ' Starts True and is cleared by any change to the path, the name or a pending attach
         ' action. It stays True only for an untouched row.
-        blnNameChanged = True
+        blnUnchanged = True
         row.Cells(ColStatus.Index).Style = objSpreadSheet.cellstyleLocked 'DEFAULT BACK COLOR.
 
         'VERIFY IF NAME HAS CHANGED.
-        If originalName.ToLower <> parentDrawing.ToLower Then
-            blnNameChanged = False
+        If fixedPath.ToLower <> existingPath.ToLower Then
+            blnUnchanged = False
             objSpreadSheet.HighlightThis(row.Cells(ColFixedPath.Index), True)
         Else
             objSpreadSheet.HighlightThis(row.Cells(ColFixedPath.Index), False)
         End If
-        If objectName.ToUpper = objectPath.ToUpper Then
+        If originalName.ToUpper = fixedName.ToUpper Then
             objSpreadSheet.HighlightThis(row.Cells(ColFixedName.Index), False)
         Else
-            blnNameChanged = False
+            blnUnchanged = False
             objSpreadSheet.HighlightThis(row.Cells(ColFixedName.Index), True)
         End If
 
         'VERIFY if an existing linked filepath still exists.
         If Not PathObject.UseRawPath Then
             Dim idx As Integer
-            If FilePathTool.PathIsRelative(originalName) Then
-                originalName = FilePathTool.FixRelativePath2Abs(
-                    originalName, PathObject.GetBaseDirectory(), FilePathTool.RelativePathFormat.Dot)
+            If FilePathTool.PathIsRelative(fixedPath) Then
+                fixedPath = FilePathTool.FixRelativePath2Abs(
+                    fixedPath, PathObject.GetBaseDirectory(), FilePathTool.RelativePathFormat.Dot)
             End If
 
             ' Everything from the first LoadText10 onward is cut before the existence check.
-            idx = originalName.IndexOf(TextResources.LoadText10())
+            idx = fixedPath.IndexOf(TextResources.LoadText10())
             If idx >= 0 Then
-                originalName = originalName.Substring(0, idx)
+                fixedPath = fixedPath.Substring(0, idx)
             End If
 
             ' An existing folder counts as present as well as an existing file.
-            blnFileMissingOrWrong = Not Microsoft.VisualBasic.FileIO.FileSystem.FileExists(originalName) AndAlso
-                                    Not Microsoft.VisualBasic.FileIO.FileSystem.DirectoryExists(originalName)
+            blnFileMissingOrWrong = Not Microsoft.VisualBasic.FileIO.FileSystem.FileExists(fixedPath) AndAlso
+                                    Not Microsoft.VisualBasic.FileIO.FileSystem.DirectoryExists(fixedPath)
         End If
 
-        Dim strSatus As String = TextResources.LoadText8()
+        Dim strStatus As String = TextResources.LoadText8()
         'SET STATUS
-        If PathObject.IsUnused Then strSatus = TextResources.LoadText165()
+        If PathObject.IsUnused Then strStatus = TextResources.LoadText165()
 
-        ' Must run before blnNameChanged is tested, because it builds the attach text and may
+        ' Must run before blnUnchanged is tested, because it builds the attach text and may
         ' clear the flag.
-        SetStatusWithOtherStuff(row, PathObject, blnNameChanged)
+        SetAttachStatus(row, PathObject, blnUnchanged)
 
-        If blnNameChanged Then
-            If strSatus = TextResources.LoadText8() Then
-                strSatus = TextResources.LoadText166()
+        If blnUnchanged Then
+            If strStatus = TextResources.LoadText8() Then
+                strStatus = TextResources.LoadText166()
             Else
-                strSatus &= TextResources.LoadText167()
+                strStatus &= TextResources.LoadText167()
             End If
         End If
 
         If blnFileMissingOrWrong Then
-            If strSatus = TextResources.LoadText8() Then
-                strSatus = TextResources.LoadText168()
+            If strStatus = TextResources.LoadText8() Then
+                strStatus = TextResources.LoadText168()
             Else
-                strSatus &= TextResources.LoadText169()
+                strStatus &= TextResources.LoadText169()
             End If
             ' Only a missing file turns the status red. Otherwise the locked style set earlier
             ' stays.
             row.Cells(ColStatus.Index).Style = myCellstyle
         End If
 
-        row.Cells(ColStatus.Index).Value = strSatus
+        row.Cells(ColStatus.Index).Value = strStatus
         ' Relies on the attach text that was just built above.
         objSpreadSheet.HighlightThis(row.Cells(ColAttach.Index),
             row.Cells(ColAttach.Index).Value.ToString.Contains(TextResources.LoadText170()))
@@ -617,9 +615,9 @@ Partial Friend Class DrawingPathsForm
     ''' NewFilePathRow stays as it is. For other modes a pending erase replaces everything else
     ''' with a red label.
     ''' </summary>
-    Private Sub SetStatusWithOtherStuff(ByVal row As DataGridViewRow,
+    Private Sub SetAttachStatus(ByVal row As DataGridViewRow,
                                         ByVal PathObject As ExternalReference,
-                                        ByRef blnNameChanged As Boolean)
+                                        ByRef blnUnchanged As Boolean)
 
         row.Cells(ColAttach.Index).Style = objSpreadSheet.cellstyleLocked
         If Not PathObject.GetMode() = ExternalReference.ReferenceMode.DataLink AndAlso
@@ -628,16 +626,16 @@ Partial Friend Class DrawingPathsForm
            Not (PathObject.GetMode() = ExternalReference.ReferenceMode.[Default]) Then
 
             If PathObject.ShouldErase Then
-                blnNameChanged = False
+                blnUnchanged = False
                 row.Cells(ColAttach.Index).Value = TextResources.LoadText171()
                 row.Cells(ColAttach.Index).Style = myCellstyle
             Else
-                SetStatusWithOtherStuff(row, PathObject)
+                SetAttachStatus(row, PathObject)
 
                 If PathObject.GetMode() = ExternalReference.ReferenceMode.Xref Then
                     'XREF
                     If PathObject.IsAttached <> PathObject.ShouldAttach Then
-                        blnNameChanged = False
+                        blnUnchanged = False
                         Dim strToggle As String
                         If PathObject.ShouldAttach Then
                             strToggle = TextResources.LoadText172()
@@ -649,10 +647,10 @@ Partial Friend Class DrawingPathsForm
 
                     ' Bind takes precedence over overlay if both are set.
                     If PathObject.ShouldBind Then
-                        blnNameChanged = False
+                        blnUnchanged = False
                         row.Cells(ColAttach.Index).Value = row.Cells(ColAttach.Index).Value.ToString() & TextResources.LoadText174()
                     ElseIf PathObject.ShouldBindInsert Then
-                        blnNameChanged = False
+                        blnUnchanged = False
                         row.Cells(ColAttach.Index).Value = row.Cells(ColAttach.Index).Value.ToString() & TextResources.LoadText175()
                     End If
                 End If
@@ -660,11 +658,11 @@ Partial Friend Class DrawingPathsForm
                 ' Reload takes precedence. Unload is shown only for references that are not
                 ' unloaded already.
                 If PathObject.ShouldReload Then
-                    blnNameChanged = False
+                    blnUnchanged = False
                     row.Cells(ColAttach.Index).Value = row.Cells(ColAttach.Index).Value.ToString() & TextResources.LoadText176()
                 ElseIf Not PathObject.IsUnloaded Then
                     If PathObject.ShouldUnload Then
-                        blnNameChanged = False
+                        blnUnchanged = False
                         row.Cells(ColAttach.Index).Value = row.Cells(ColAttach.Index).Value.ToString() & TextResources.LoadText177()
                     End If
                 End If
@@ -683,7 +681,7 @@ Partial Friend Class DrawingPathsForm
     ''' </summary>
     Private Sub OpenDWG(ByVal sender As Object, ByVal e As EventArgs) Handles OpenFolderButton.Click, OpenDrawingButton.Click
 
-        Dim Str As String = Nothing
+        Dim strPath As String = Nothing
         Dim Ext As String
         Dim err1 As Exception
         Dim err2 As Exception
@@ -692,30 +690,30 @@ Partial Friend Class DrawingPathsForm
         ' TabIndex agree.
         If Me.TabControl.SelectedIndex = Me.TabPage1.TabIndex Then
             Try
-                Str = DgvDrawings.SelectedCells(0).OwningRow.Cells(ColDrawings.Index).Value.ToString
+                strPath = DgvDrawings.SelectedCells(0).OwningRow.Cells(ColDrawings.Index).Value.ToString
             Catch err1
             End Try
         Else
             Try
-                Str = DgvFilePaths.SelectedCells(0).OwningRow.Cells(ColParentDrawings.Index).ToolTipText
+                strPath = DgvFilePaths.SelectedCells(0).OwningRow.Cells(ColParentDrawings.Index).ToolTipText
             Catch err2
             End Try
         End If
 
-        If Str <> TextResources.LoadText8() Then
+        If strPath <> TextResources.LoadText8() Then
 
-            Ext = Path.GetExtension(Str).ToLower
+            Ext = Path.GetExtension(strPath).ToLower
             ' The folder button or an extension equal to LoadText178 starts a LoadText179
             ' process with the path as argument instead of opening it in AutoCAD.
             If sender Is Me.OpenFolderButton OrElse Ext = TextResources.LoadText178() Then
                 System.Diagnostics.Process.Start(New ProcessStartInfo With _
-                {.FileName = TextResources.LoadText179(), .Arguments = TextResources.LoadText180() & Str & TextResources.LoadText181()})
+                {.FileName = TextResources.LoadText179(), .Arguments = TextResources.LoadText180() & strPath & TextResources.LoadText181()})
             Else
                 If Not Ext = TextResources.LoadText178() Then
                     ' An already open drawing is activated rather than opened twice. Option
                     ' Compare Text makes the name match ignore case.
                     For Each dwg As Document In Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
-                        If dwg.Name = Str Then
+                        If dwg.Name = strPath Then
                             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument = dwg
                             Return
                         End If
@@ -724,10 +722,10 @@ Partial Friend Class DrawingPathsForm
                     Dim DWG2 As Document
                     Try
                         ' Opened with forReadOnly False.
-                        DWG2 = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Open(Str, False)
+                        DWG2 = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Open(strPath, False)
                         Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument = DWG2
                     Catch exp As Exception
-                        MessageBox.Show(TextResources.LoadText182() & Str & TextResources.LoadText183() &
+                        MessageBox.Show(TextResources.LoadText182() & strPath & TextResources.LoadText183() &
                                         exp.Message, My.Application.Info.CompanyName)
                     End Try
                 End If
@@ -754,7 +752,7 @@ Partial Friend Class DrawingPathsForm
     End Sub
 
     Private Sub EditFiles(ByVal sender As Object, ByVal e As EventArgs) Handles EditButton.Click
-        Dim f3 As frmEdit = New frmEdit
+        Dim editForm As frmEdit = New frmEdit
 
         ' The dialog is shown only when rows are selected. Its single choice is applied to
         ' every selected row.
@@ -768,14 +766,14 @@ Partial Friend Class DrawingPathsForm
         Me.SuspendLayout()
         Me.DgvFilePaths.SuspendLayout()
 
-        If f3.ShowDialog(Me) = DialogResult.OK Then
+        If editForm.ShowDialog(Me) = DialogResult.OK Then
 
             MessageBoxX.Lock(False)
             For Each row In rows
                 ' A failing row is reported and the loop goes on with the next one.
                 Try
                     If row IsNot objSpreadSheet.filterrow AndAlso Not row.IsNewRow Then
-                        Apply_Edit_Stuff2PathObject(row, f3)
+                        ApplyEdit(row, editForm)
                         FixPath(row)
                     End If
                 Catch err3 As Exception
@@ -784,7 +782,7 @@ Partial Friend Class DrawingPathsForm
             Next
             MessageBoxX.Release(Nothing)
         End If
-        f3.Dispose()
+        editForm.Dispose()
 
         Me.DgvFilePaths.ResumeLayout()
         Me.ResumeLayout()
@@ -795,11 +793,11 @@ Partial Friend Class DrawingPathsForm
     ''' The button that closed the dialog decides the action, checked in this order. With no
     ''' button match, the radio options decide.
     ''' </summary>
-    Private Sub Apply_Edit_Stuff2PathObject(ByVal row As DataGridViewRow, ByVal f3 As frmEdit)
+    Private Sub ApplyEdit(ByVal row As DataGridViewRow, ByVal editForm As frmEdit)
 
         Dim objXRef As ExternalReference
         objXRef = TryCast(row.Tag, ExternalReference)
-        If f3.clicked Is f3.ClearButton Then
+        If editForm.clicked Is editForm.ClearButton Then
             objXRef.ShouldErase = False
             objXRef.ShouldBind = False
             objXRef.ShouldBindInsert = False
@@ -808,15 +806,15 @@ Partial Friend Class DrawingPathsForm
             ' Copying IsAttached cancels any pending attach-type change.
             objXRef.ShouldAttach = objXRef.IsAttached
 
-        ElseIf f3.clicked Is f3.FindAndReplaceButton Then
+        ElseIf editForm.clicked Is editForm.FindAndReplaceButton Then
 
-            Dim strFind As String = f3.FindTextBox.Text
-            Dim strReplace As String = f3.ReplaceTextBox.Text
+            Dim strFind As String = editForm.FindTextBox.Text
+            Dim strReplace As String = editForm.ReplaceTextBox.Text
 
             ' A plain case-sensitive replace of every occurrence in the fixed path cell. For
             ' example "C:\Old\a.dwg", find "Old", replace "New" gives "C:\New\a.dwg". The
             ' object changes only at OK.
-            If Not f3.FindTextBox.Text = TextResources.LoadText8() Then
+            If Not editForm.FindTextBox.Text = TextResources.LoadText8() Then
 
                 Dim newOriginalPath As String = row.Cells(ColFixedPath.Index).Value.ToString
                 newOriginalPath = newOriginalPath.Replace(strFind, strReplace)
@@ -824,20 +822,20 @@ Partial Friend Class DrawingPathsForm
 
             End If
 
-        ElseIf f3.clicked Is f3.ChangeToAttachedButton Then
+        ElseIf editForm.clicked Is editForm.ChangeToAttachedButton Then
             objXRef.ShouldAttach = True
             objXRef.ShouldErase = False
 
-        ElseIf f3.clicked Is f3.ChangeToOverlayButton Then
+        ElseIf editForm.clicked Is editForm.ChangeToOverlayButton Then
             objXRef.ShouldAttach = False
             objXRef.ShouldErase = False
 
-        ElseIf f3.clicked Is f3.DetachButton Then
+        ElseIf editForm.clicked Is editForm.DetachButton Then
             ' Other pending flags are kept, but while ShouldErase is set the attach cell shows
             ' only the erase label.
             objXRef.ShouldErase = True
 
-        ElseIf f3.clicked Is f3.BindButton Then
+        ElseIf editForm.clicked Is editForm.BindButton Then
             objXRef.ShouldBind = True
             objXRef.ShouldBindInsert = False
             objXRef.ShouldErase = False
@@ -845,7 +843,7 @@ Partial Friend Class DrawingPathsForm
             objXRef.ShouldReload = False
             objXRef.ShouldAttach = objXRef.IsAttached
 
-        ElseIf f3.clicked Is f3.BindInsertButton Then
+        ElseIf editForm.clicked Is editForm.BindInsertButton Then
             objXRef.ShouldBindInsert = True
             objXRef.ShouldBind = False
             objXRef.ShouldErase = False
@@ -853,21 +851,21 @@ Partial Friend Class DrawingPathsForm
             objXRef.ShouldReload = False
             objXRef.ShouldAttach = objXRef.IsAttached
 
-        ElseIf f3.clicked Is f3.UnloadButton Then
+        ElseIf editForm.clicked Is editForm.UnloadButton Then
             objXRef.ShouldUnload = True
             objXRef.ShouldReload = False
             objXRef.ShouldBindInsert = False
             objXRef.ShouldBind = False
             objXRef.ShouldErase = False
 
-        ElseIf f3.clicked Is f3.ReloadButton Then
+        ElseIf editForm.clicked Is editForm.ReloadButton Then
             objXRef.ShouldUnload = False
             objXRef.ShouldReload = True
             objXRef.ShouldBindInsert = False
             objXRef.ShouldBind = False
             objXRef.ShouldErase = False
 
-        ElseIf f3.TargetFixedRadio.Checked AndAlso f3.FixedPathRadio.Checked Then
+        ElseIf editForm.TargetFixedRadio.Checked AndAlso editForm.FixedPathRadio.Checked Then
             MessageBoxX.Show(TextResources.LoadText186(), False, False, False)
 
         Else
@@ -896,7 +894,7 @@ Partial Friend Class DrawingPathsForm
 
             ' Sets the fixed name to the original file name without extension. For example
             ' "..\x\Plan A.dwg" gives "Plan A".
-            If f3.RenameRadio.Checked AndAlso f3.SavedPathRadio.Checked Then
+            If editForm.RenameRadio.Checked AndAlso editForm.SavedPathRadio.Checked Then
 
                 row.Cells(ColFixedName.Index).Value = strFileNameOnly
                 Exit Sub
@@ -946,7 +944,7 @@ Partial Friend Class DrawingPathsForm
                 End If
             End If
 
-            If f3.RenameRadio.Checked Then
+            If editForm.RenameRadio.Checked Then
                 If strFileNameToFind = TextResources.LoadText8() Then
                     row.Cells(ColFixedName.Index).Value = strFileNameOnly
                 Else
