@@ -28,7 +28,7 @@ Public Class md_Commands
     ' Holder for the fix results
     Private Shared dwgfixinfo As List(Of ReferenceManager)
     ' Result form
-    Private Shared batchfixrefsprogressbar As DrawingPathsForm
+    Private Shared resultsForm As DrawingPathsForm
     ''' <summary>
     ''' Expected license answer; both the command gate and IsLicensed compare against it.
     ''' </summary>
@@ -281,11 +281,11 @@ Public Class md_Commands
         End If
 
         ' Close the window if it is loaded already
-        If batchfixrefsprogressbar IsNot Nothing Then
+        If resultsForm IsNot Nothing Then
             Try
                 ' The previous result form is closed before a new selection, so only one is open
                 ' at a time.
-                batchfixrefsprogressbar.Close()
+                resultsForm.Close()
             Catch e As System.Exception
                 ' Not to worry
             End Try
@@ -310,7 +310,7 @@ Public Class md_Commands
 
         ' Prepare
         ' Fix files and collect a list of changed drawings
-        FixFiles2(dwgfiles)
+        FixFiles(dwgfiles)
 
         ' Show list of fix drawings
         Showdone()
@@ -324,19 +324,19 @@ Public Class md_Commands
     ''' Processes the selection, then repeats with newly found referenced files until a pass finds
     ''' none or Cancel is clicked.
     ''' </summary>
-    Private Shared Sub FixFiles2(ByVal dwgfiles As ReadOnlyCollection(Of String))
+    Private Shared Sub FixFiles(ByVal dwgfiles As ReadOnlyCollection(Of String))
         ' We shall collect the info in the list dwgfixinfo
         dwgfixinfo = New List(Of ReferenceManager)
 
         ' Progressing
         Dim prog As New ProgressionBarX(Nothing)
         Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog(prog.DisplayForm)
-        ' l holds the upper-cased names of every file seen or queued in any pass, so a file is
-        ' never queued twice.
-        Dim l As New List(Of String)()  ' for storing uppercase filenames for the comparison
-        Dim l2 As New List(Of String)()
+        ' seen holds the upper-cased names of every file seen or queued in any pass, so a file
+        ' is never queued twice.
+        Dim seen As New List(Of String)()  ' for storing uppercase filenames for the comparison
+        Dim found As New List(Of String)()
         Do
-            l2.Clear()
+            found.Clear()
             Dim ix As Integer = 0
             For Each file As String In dwgfiles
 
@@ -344,7 +344,7 @@ Public Class md_Commands
                     (Path.GetExtension(file).ToLower = TextResources.LoadText178())
                 ' Recorded before processing, so a file whose repair throws is not queued again
                 ' either.
-                l.Add(file.ToUpper())
+                seen.Add(file.ToUpper())
 
                 Try
                     ix += 1
@@ -358,37 +358,37 @@ Public Class md_Commands
                     End If
 
                     ' Fix a drawing and get some info on the change
-                    Dim dwgfixinfo2 As ReferenceManager
+                    Dim fixInfo As ReferenceManager
 
                     If isdrawing Then
-                        dwgfixinfo2 = New ReferenceManager(file, True)
+                        fixInfo = New ReferenceManager(file, True)
                     Else
-                        dwgfixinfo2 = New ReferenceManager(file)
+                        fixInfo = New ReferenceManager(file)
                     End If
 
                     ' A file whose ReferenceManager constructor throws never reaches this list and
                     ' is skipped silently.
-                    dwgfixinfo.Add(dwgfixinfo2)
+                    dwgfixinfo.Add(fixInfo)
 
                     ' Add new xrefs to run through
                     If isdrawing = False AndAlso My.Settings.OpenDrawingIncludingXrefs Then
-                        For Each aRecord As ExternalReference In dwgfixinfo2._xrefRefs.Values
-                            Dim patch2full2 As String
+                        For Each aRecord As ExternalReference In fixInfo._xrefRefs.Values
+                            Dim fullPath As String
                             ' Relative paths are made absolute from the reference's base directory
                             ' before checking that they exist.
                             If aRecord.IsPathRelative() Then
-                                patch2full2 = FilePathTool.FixRelativePath2Abs(aRecord.FullPath,
+                                fullPath = FilePathTool.FixRelativePath2Abs(aRecord.FullPath,
                                                                aRecord.GetBaseDirectory(),
                                                                aRecord.PathFormat)
                             Else
-                                patch2full2 = aRecord.FullPath
+                                fullPath = aRecord.FullPath
                             End If
                             ' Add missing xref
-                            If (IO.File.Exists(patch2full2)) AndAlso
-                                (l.Contains(patch2full2.ToUpper) = False) Then
+                            If (IO.File.Exists(fullPath)) AndAlso
+                                (seen.Contains(fullPath.ToUpper) = False) Then
                                 ' Add missing file to be processed
-                                l2.Add(patch2full2)
-                                l.Add(patch2full2.ToUpper)
+                                found.Add(fullPath)
+                                seen.Add(fullPath.ToUpper)
                             End If
                         Next
                     End If
@@ -401,17 +401,17 @@ Public Class md_Commands
                     ' Silent skip dwg file until dwgprops are fixed
                 End Try
             Next
-            If l2.Count <= 0 OrElse prog.CancelClicked Then
+            If found.Count <= 0 OrElse prog.CancelClicked Then
                 Exit Do ' nothing added, already here, or cancelled
             End If
-            ' ReadOnlyCollection only wraps the list, and l2 is cleared at the start of the next
-            ' pass, so the next pass needs its own copy.
-            Dim l3 As New List(Of String)() ' create a local list
-            l3.AddRange(l2)                 ' fill it with data
+            ' ReadOnlyCollection only wraps the list, and found is cleared at the start of the
+            ' next pass, so the next pass needs its own copy.
+            Dim nextFiles As New List(Of String)() ' create a local list
+            nextFiles.AddRange(found)              ' fill it with data
 
             ' This changes only the parameter; the shared dwgfiles keeps the user's original
             ' selection.
-            dwgfiles = New ReadOnlyCollection(Of String)(l3)    ' expand collection
+            dwgfiles = New ReadOnlyCollection(Of String)(nextFiles) ' expand collection
 
         Loop
         ' All done
@@ -420,12 +420,12 @@ Public Class md_Commands
 
     Private Shared Sub Showdone()
         ' A new form each run, kept in the shared field so the next run can close it.
-        batchfixrefsprogressbar = New DrawingPathsForm
-        batchfixrefsprogressbar.ShowInTaskbar = True
-        batchfixrefsprogressbar.LoadDrawings(dwgfixinfo, False)
+        resultsForm = New DrawingPathsForm
+        resultsForm.ShowInTaskbar = True
+        resultsForm.LoadDrawings(dwgfixinfo, False)
 
         ' Make sure the current window does not hide this.
-        Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog(batchfixrefsprogressbar)
+        Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog(resultsForm)
 
     End Sub
 

@@ -39,9 +39,9 @@ Public Class CommandTests
         Return CType(GetShared(GetType(md_Commands), "dwgfiles"), ReadOnlyCollection(Of String))
     End Function
 
-    ''' <summary>Runs FixFiles2 on the files and returns dwgfixinfo.</summary>
+    ''' <summary>Runs FixFiles on the files and returns dwgfixinfo.</summary>
     Private Shared Function Scan(ParamArray files As String()) As List(Of ReferenceManager)
-        CallShared(GetType(md_Commands), "FixFiles2", New ReadOnlyCollection(Of String)(files))
+        CallShared(GetType(md_Commands), "FixFiles", New ReadOnlyCollection(Of String)(files))
         Return CType(GetShared(GetType(md_Commands), "dwgfixinfo"), List(Of ReferenceManager))
     End Function
 
