@@ -19,7 +19,7 @@ Public Class frmEdit
     ''' Shared by every action button: saves the inputs, then records the sender in clicked so the
     ''' caller can tell which action was chosen.
     ''' </summary>
-    Private Sub FindAndReplace(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyFileNameButton.Click, FindAndReplaceButton.Click, DetachButton.Click, ChangeToOverlayButton.Click, ChangeToAttachedButton.Click, UnloadButton.Click, ReloadButton.Click, ClearButton.Click, BindInsertButton.Click, BindButton.Click
+    Private Sub ActionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyFileNameButton.Click, FindAndReplaceButton.Click, DetachButton.Click, ChangeToOverlayButton.Click, ChangeToAttachedButton.Click, UnloadButton.Click, ReloadButton.Click, ClearButton.Click, BindInsertButton.Click, BindButton.Click
         My.Settings.EditFind = FindTextBox.Text
         My.Settings.EditReplace = ReplaceTextBox.Text
 

@@ -5,7 +5,7 @@ Imports Mode = DrawingLinks.ExternalReference.ReferenceMode
 Imports Format = DrawingLinks.FilePathTool.RelativePathFormat
 
 ''' <summary>
-''' The rules the jobs rest on. Paths are a temp folder plus Windows parts: under MONO_IOMAP `\` is a
+''' The rules that scanning, the form and saving rest on. Paths are a temp folder plus Windows parts: under MONO_IOMAP `\` is a
 ''' separator and GetDirectoryName hands back the folder with `/`, so the temp folder is written that way.
 ''' </summary>
 Public Class RuleTests

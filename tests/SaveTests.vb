@@ -2,7 +2,7 @@ Imports System.IO
 Imports App.Text
 Imports Core = Autodesk.AutoCAD.ApplicationServices.Core
 
-''' <summary>Job 10 (OK writes and saves the changes) and job 11 (Open Drawing / Open Folder).</summary>
+''' <summary>OK writes and saves the changes; Open Drawing and Open Folder.</summary>
 Public Class SaveTests
 
     ''' <summary>Message boxes closed while OK ran.</summary>
