@@ -876,8 +876,8 @@ Partial Friend Class DrawingPathsForm
             Dim strOriginalPath As String = objXRef.OriginalPath
             ' Cut only when LoadText10 is found past position 0, unlike FixPath, which also
             ' cuts at 0.
-            Dim slashCheck As Integer = strOriginalPath.IndexOf(TextResources.LoadText10())
-            If slashCheck > 0 Then strOriginalPath = strOriginalPath.Substring(0, slashCheck)
+            Dim tailStart As Integer = strOriginalPath.IndexOf(TextResources.LoadText10())
+            If tailStart > 0 Then strOriginalPath = strOriginalPath.Substring(0, tailStart)
 
             If FilePathTool.PathIsRelative(strOriginalPath) Then _
             strOriginalPath = FilePathTool.FixRelativePath2Abs(
@@ -908,8 +908,8 @@ Partial Friend Class DrawingPathsForm
             If strcurrentPath = TextResources.LoadText8() Then
                 strcurrentPath = strOriginalPath
             Else
-                slashCheck = strcurrentPath.IndexOf(TextResources.LoadText10())
-                If slashCheck > 0 Then strcurrentPath = strcurrentPath.Substring(0, slashCheck)
+                tailStart = strcurrentPath.IndexOf(TextResources.LoadText10())
+                If tailStart > 0 Then strcurrentPath = strcurrentPath.Substring(0, tailStart)
 
                 If FilePathTool.PathIsRelative(strcurrentPath) Then _
                 strcurrentPath = FilePathTool.FixRelativePath2Abs(
