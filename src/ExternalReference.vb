@@ -148,8 +148,8 @@ Friend Class ExternalReference
 
     ''' <summary>
     ''' Erase always counts as a change. The load, unload and bind flags only count for kinds
-    ''' other than DataLink, ExtractionFile, ExtractionFolder and Default. Unload only counts when the link is not
-    ''' already unloaded.
+    ''' other than DataLink, ExtractionFile, ExtractionFolder and Default. Unload only counts
+    ''' when the link is not already unloaded.
     ''' </summary>
     Public Function NeedsUpdate() As Boolean
         If ShouldErase Then Return True

@@ -424,8 +424,8 @@ Friend Class ReferenceManager
 
                     If fr.ApplyToBlock(modBr) Then
                         doOverwriteDrawing = True
-                        ' Bound, bind-inserted or unloaded xrefs are not reloaded. Erased ones and ones
-                        ' that were already unloaded are not reloaded either.
+                        ' Bound, bind-inserted or unloaded xrefs are not reloaded. Erased ones and
+                        ' ones that were already unloaded are not reloaded either.
                         If fr.ShouldBind Or
                             fr.ShouldBindInsert Then
                         ElseIf fr.ShouldUnload Then

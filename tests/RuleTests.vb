@@ -5,8 +5,9 @@ Imports Mode = DrawingLinks.ExternalReference.ReferenceMode
 Imports Format = DrawingLinks.FilePathTool.RelativePathFormat
 
 ''' <summary>
-''' The rules that scanning, the form and saving rest on. Paths are a temp folder plus Windows parts: under MONO_IOMAP `\` is a
-''' separator and GetDirectoryName hands back the folder with `/`, so the temp folder is written that way.
+''' The rules that scanning, the form and saving rest on. Paths are a temp folder plus Windows parts:
+''' under MONO_IOMAP `\` is a separator and GetDirectoryName hands back the folder with `/`, so the temp
+''' folder is written that way.
 ''' </summary>
 Public Class RuleTests
 
